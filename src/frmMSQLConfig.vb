@@ -42,6 +42,7 @@ Public Class frmMSQLConfig
 
         txtKeyPos.Text = My.Settings.KeyPOS
         txtPathApp.Text = My.Settings.MSQLServer
+        txtFileTraining.Text = My.Settings.FileTraining
 
         txtRemoteServer.Text = My.Settings.MSQLRemoteServer
         txtRemoteUser.Text = My.Settings.MSQLRemoteUser
@@ -330,7 +331,7 @@ Public Class frmMSQLConfig
 
         ' The shared values are updated for the current run as well as saved. The message still
         ' asks for a restart.
-        m_ImportType = cmbTipoSync.Text
+        m_ImportType = cmbTipoSync.Text.ToUpper
         m_KeyPos = txtKeyPos.Text
         MSQL_Server = txtPathApp.Text
         MSQL_FileTraining = txtFileTraining.Text

@@ -10,6 +10,9 @@ Imports Newtonsoft.Json
 Partial Module mdlSyncPM
 
 #Region "Variabili public"
+    Public Enum iconaSync
+        Lavorazione = 2
+    End Enum
 #End Region
 
 #Region "FUNZIONI"

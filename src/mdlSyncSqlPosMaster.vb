@@ -1970,7 +1970,7 @@ Module mdlSyncSqlPosMaster
             ' and is retried.
             If bolRet = True Then
                 ExecuteQuery("UPDATE ARTICOLI SET GuidUpdate='" & Guid.NewGuid.ToString & "' WHERE id_sys=" & ROW("id_sys").ToString)
-                myForm.eventSetLog(Now() & " - Update Articolo ID: " & ROW("GuidCloud").ToString & " - " & ROW("Articolo").ToString.ToUpper, True)
+                myForm.eventSetLog(Now() & " - Update Articolo ID: " & ROW("GuidCloud").ToString & " - " & ROW("Articolo").ToString.ToUpper)
             End If
         Next
 
@@ -2019,7 +2019,7 @@ Module mdlSyncSqlPosMaster
 
             If bolRet = True Then
                 ExecuteQuery("UPDATE Categorie_Varianti SET GuidUpdate='" & Guid.NewGuid.ToString & "' WHERE id_sys=" & ROW("id_sys").ToString)
-                myForm.eventSetLog(Now() & " - Update Variante ID: " & ROW("GuidCloud").ToString & " - " & ROW("Descrizione").ToString, True)
+                myForm.eventSetLog(Now() & " - Update Variante ID: " & ROW("GuidCloud").ToString & " - " & ROW("Descrizione").ToString)
             End If
         Next
         table.Dispose()
@@ -2089,7 +2089,7 @@ Module mdlSyncSqlPosMaster
 
             If bolRet = True Then
                 ExecuteQuery("UPDATE Utenti SET GuidUpdate='" & Guid.NewGuid.ToString & "' WHERE id_sys=" & ROW("id_sys").ToString)
-                myForm.eventSetLog(Now() & " - Update Operatore ID: " & ROW("GuidCloud").ToString & " - " & ROW("Utente").ToString.ToUpper, True)
+                myForm.eventSetLog(Now() & " - Update Operatore ID: " & ROW("GuidCloud").ToString & " - " & ROW("Utente").ToString.ToUpper)
             End If
 
         Next
