@@ -43,8 +43,8 @@ Partial Module mdlSyncPM
         On Error Resume Next
 
         Dim strConnection As String = String.Empty
-        Dim strConnectionSQL As String = "Provider=SQL Server Native Client 11.0; Server=" & MSQL_LocalServer & ";Database=" & MSQL_LocalDatabase & ";UID=" & MSQL_LocalUser & ";PWD=" & MSQL_LocalPassword & ";"
-        Dim strConnectionSQLPosRest As String = "Provider=SQL Server Native Client 11.0; Server=" & MSQL_LocalServer & ";Database=" & MSQL_LocalDatabase & ";UID=" & MSQL_LocalUser & ";PWD=" & MSQL_LocalPassword & ";"
+        Dim strConnectionSQL As String = "Provider=SQLNCLI11; Server=" & MSQL_LocalServer & ";Database=" & MSQL_LocalDatabase & ";UID=" & MSQL_LocalUser & ";PWD=" & MSQL_LocalPassword & ";"
+        Dim strConnectionSQLPosRest As String = "Provider=SQLNCLI11; Server=" & MSQL_LocalServer & ";Database=" & MSQL_LocalDatabase & ";UID=" & MSQL_LocalUser & ";PWD=" & MSQL_LocalPassword & ";"
 
         If (IO.File.Exists(strDB) = True) Then
             strConnection = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDB & ";Jet OLEDB:Database Password=" & strPasswordDB & ";Mode=Share Deny None"
