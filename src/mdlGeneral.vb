@@ -712,9 +712,9 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
         Dim oDT As New System.Data.DataTable
 
         Try
-            ' Uses its own fixed connection string, independent of the settings and of
-            ' m_RemoteConnectionString.
-            connDB.ConnectionString = "Data Source=203.0.113.10,1793;Initial Catalog=ZenlenorLiveOperatori;Persist Security Info=True;User ID=net;Password=<PASSWORD>;"
+            ' Uses its own connection string, independent of m_RemoteConnectionString; the server
+            ' comes from the OperatoriServer setting.
+            connDB.ConnectionString = "Data Source=" & My.Settings.OperatoriServer & ";Initial Catalog=ZenlenorLiveOperatori;Persist Security Info=True;User ID=net;Password=<PASSWORD>;"
             connDB.Open()
 
             comDB = New SqlDataAdapter(strSQL, connDB)

@@ -10,9 +10,13 @@ Public Class Answerer
     Private ReadOnly steps As New Queue(Of Func(Of Form, Boolean))
     Private WithEvents tmr As New Timer With {.Interval = 150}
     Public Shared ReadOnly Messages As New List(Of String)
+    Private Shared current As Answerer
 
+    ''' <summary>Takes over from the answerer before it, whose steps are dropped.</summary>
     Public Sub New(ParamArray todo() As Func(Of Form, Boolean))
-        For Each s In todo
+        If current IsNot Nothing Then current.tmr.Stop()
+        current = Me
+        For Each s In todo.Where(Function(t) t IsNot Nothing)
             steps.Enqueue(s)
         Next
         tmr.Start()
@@ -51,6 +55,10 @@ Public Class Answerer
                    Return True
                End Function
     End Function
+
+    Public Shared Sub Press(f As Form, keys As Keys)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {New KeyEventArgs(keys)})
+    End Sub
 
     Public Shared Sub Click(c As Object)
         c.GetType().GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
@@ -140,6 +148,7 @@ Friend Module Stubs
         MSQL_RemoteDatabase = RemoteDB
         MSQL_RemoteUser = "syncuser"
         MSQL_RemotePassword = "test"
+        m_RemoteConnectionString = ""
         m_FirstOpen = True
         m_StopSync = False
         CloseConnectionPosMaster()
