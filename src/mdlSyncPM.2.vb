@@ -68,7 +68,7 @@ Partial Module mdlSyncPM
             Else
                 ' The position joins the department ordinal and the article ordinal as text. With
                 ' OrdinaleReparto 3 and OrdinaleArticolo 12 the value is 312.
-                mySql.sqlSetField("posizione", dR.Item("OrdinaleReparto").ToString & FormatNumber(CInt(dR.Item("OrdinaleArticolo").ToString), "00"), clsSqlDB.sqlTipoDati.Numerico)
+                mySql.sqlSetField("posizione", dR.Item("OrdinaleReparto").ToString & Format(CInt(dR.Item("OrdinaleArticolo").ToString), "00"), clsSqlDB.sqlTipoDati.Numerico)
             End If
             'Preferiti
             If dR.Item("PrimaPagina") = True Then
@@ -112,7 +112,7 @@ Partial Module mdlSyncPM
                 If idCategoriaNewReparto = 0 Then
                     ' An unknown department is created as a child of VARIE. The table is reloaded
                     ' so following rows of the same department find it.
-                    AddCategoryNew(dR.Item("reparto").ToString, idCategoriaVarie, 999)
+                    idCategoriaNewReparto = AddCategoryNew(dR.Item("reparto").ToString, idCategoriaVarie, 999)
                     dtRemoteCategorie = getDataTable("SELECT * FROM CATEGORIE", "Table", False)
                 End If
                 'Imposto varie

@@ -31,10 +31,8 @@ Partial Module mdlSyncPM
         Dim lIdSys As Long = getIDAttivita()
 
 
-        If m_ImportType = "POSMASTER" Then m_Dir = "C:\PosMaster3\Settings"
-        If m_ImportType = "RISTOQUICK" Then m_Dir = "C:\RistoQuick\Settings"
-        If m_ImportType = "POSBY" Then m_Dir = "C:\Posby\Settings"
-        If m_ImportType = "POSMASTERSQL" Then m_Dir = "C:\PosMaster3\Settings"
+        ' Settings.dat is in the Settings folder of the till's install folder.
+        m_Dir = MSQL_Server & "\Settings"
 
 
         ' Each line of Settings.dat is read whole into column 0 and parsed below as KEY;value.
@@ -272,11 +270,9 @@ Partial Module mdlSyncPM
         If getDataTableCount("Tavoli", "") > 0 Then bolMultiSala = True
 
         'Gestione Modifica PosBy
-        If m_ImportType = "POSMASTER" Then m_Dir = "C:\PosMaster3"
-        If m_ImportType = "RISTOQUICK" Then m_Dir = "C:\RistoQuick"
+        m_Dir = MSQL_Server
         ' For POSBY both branches pick the same Dati files.
         If m_ImportType = "POSBY" Then
-            m_Dir = "C:\Posby"
             If File.Exists(m_Dir & "\Dati\SetSale.dat") = True Then
                 m_DirSale = m_Dir & "\Dati\SetSale.dat"
                 m_DirTavoli = m_Dir & "\Dati\MappaSale.dat"

@@ -119,6 +119,26 @@ Friend Module Stubs
         Return dir
     End Function
 
+    ''' <summary>Fills a till folder with tests/Data: tables, logs and the Settings files.</summary>
+    Public Sub FillTill(dir As String, Optional mainFile As String = "POSMaster3.mdb")
+        Dim data As String = Path.Combine(Root, "tests", "Data")
+        Till(Path.Combine(dir, mainFile), File.ReadAllText(Path.Combine(data, "till-data.sql")))
+        For Each f As String In {"LogCANC.dat", "LogSTOR.dat"}
+            Till(Path.Combine(dir, "Dati", "Log", f), File.ReadAllText(Path.Combine(data, "till-log.sql")))
+        Next
+        For Each f As String In {"Settings.dat", "SetSale.dat", "MappaTavoli.dat"}
+            File.Copy(Path.Combine(data, f), Path.Combine(dir, "Settings", f))
+        Next
+    End Sub
+
+    ''' <summary>One pass of the sync worker (frmSync.sincInitPosMaster): the till and the remote
+    ''' database are opened, then ImportPosMaster runs with myForm set.</summary>
+    Public Function SyncPass(form As frmSync) As Boolean
+        myForm = form
+        If Not OpenConnectionPosMaster(m_ImportType.ToUpper) OrElse Not OpenRemoteConnection(False) Then Return False
+        Return ImportPosMaster(m_ImportType.ToUpper())
+    End Function
+
     Public Function Till(file As String, sql As String) As DataTable
         Using c As New SqliteConnection("Data Source=" & file)
             c.Open()

@@ -304,6 +304,7 @@ Class TdsSession
             Next
             If statements.Count = 0 AndAlso Not isRpc Then WriteDone(&HFD, 0, 0)
         Catch ex As PostgresException
+            Console.WriteLine("error " & ex.MessageText & " in: " & sql)
             WriteError(Shim.ErrorNumber(ex), ex.MessageText)
             failed = True
         Catch ex As Exception When TypeOf ex IsNot IOException
