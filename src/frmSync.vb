@@ -239,6 +239,7 @@ Public Class frmSync
 
         If My.Settings.InviaReport = False Then
             tTimerReport.Enabled = False
+            Exit Sub
         End If
 
         ' Turned off on the first tick for the same reason: sincInitReport keeps running on its

@@ -329,12 +329,9 @@ Partial Module mdlSyncPM
         ' the caller.
         Try
             ' Configurazione client SMTP
-            Dim smtp As New System.Net.Mail.SmtpClient("smtp.mail.example")
+            Dim smtp As New System.Net.Mail.SmtpClient(m_SmtpServer)
             smtp.Port = 587
-            smtp.UseDefaultCredentials = True
-            ' This assignment must stay after UseDefaultCredentials = True, because setting that
-            ' property to True replaces Credentials with the default Windows credentials and would
-            ' discard the account given here.
+            ' The report account is the only credential; default Windows credentials are not used.
             smtp.Credentials = New System.Net.NetworkCredential("report@mail.example", "YOUR_SMTP_PASSWORD")
             smtp.EnableSsl = False
             smtp.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network

@@ -159,7 +159,9 @@ Friend Module Stubs
         Settings.MSQLRemoteDB = RemoteDB
         Settings.MSQLRemoteUser = "syncuser"
         Settings.MSQLRemotePassword = "test"
-        Settings.OperatoriServer = SqlServer
+        MSQL_OperatoriServer = SqlServer
+        m_SmtpServer = "127.0.0.1"
+        m_Local_Dir_Temp = Path.GetTempPath()
         m_ImportType = importType
         m_KeyPos = "POS1"
         MSQL_Server = tillFolder
