@@ -217,11 +217,19 @@ Public Class frmSync
 
         If MsgBox("Vuoi aggiornare il database locale?", MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
 
+            ' As a sync pass does: the exports log through myForm and write through the till's
+            ' connection, which is open only while they run.
+            myForm = Me
+            OpenConnectionPosMaster(m_ImportType.ToUpper())
+            OpenRemoteConnection()
+
             ExportPosMasterArticoli(m_ImportType.ToUpper())
 
             ExportPosMasterVarianti(m_ImportType.ToUpper())
 
             ExportPosMasterOperatori(m_ImportType.ToUpper())
+
+            CloseConnectionPosMaster()
 
             Me.WindowState = FormWindowState.Maximized
             Me.Show()

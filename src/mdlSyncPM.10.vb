@@ -170,6 +170,7 @@ Partial Module mdlSyncPM
                     "ScontiTerminale=" & ValoreNumericoAccess(aRow("ScontiTerminale")) & ", " & _
                     "StorniTerminale=" & ValoreNumericoAccess(aRow("StorniTerminale")) & ", " & _
                     "PrezziTerminale=" & ValoreNumericoAccess(aRow("PrezziTerminale")) & " WHERE CodiceOperatore=" & ValoreNumericoAccess(aRow("GuidCloud"))
+                result = ExecuteAccessQuery(cSQL, oConnPM, False)
             Else
                 Dim checkDT As DataTable = getAccessDataTable(oConn, "SELECT * FROM Operatori WHERE CodiceOperatore='" & aRow("GuidCloud").ToString.Replace("'", "''") & "'", False)
                 If checkDT.Rows.Count > 0 Then
