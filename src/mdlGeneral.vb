@@ -52,8 +52,6 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
     Public MSQL_LocalDatabase As String = My.Settings.PosBySQLDB
     Public MSQL_LocalUser As String = My.Settings.PosBySQLUser
     Public MSQL_LocalPassword As String = My.Settings.PosBySQLPassword
-    Public MSQL_OperatoriServer As String = My.Settings.OperatoriServer
-    Public m_SmtpServer As String = My.Settings.SmtpServer
 
     'CODICE ACCESSO CAMBIO RAPIDO
     Public m_AppZenlenor As Boolean = True
@@ -716,7 +714,7 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
         Try
             ' Uses its own connection string, independent of m_RemoteConnectionString; the server
             ' comes from the OperatoriServer setting.
-            connDB.ConnectionString = "Data Source=" & MSQL_OperatoriServer & ";Initial Catalog=ZenlenorLiveOperatori;Persist Security Info=True;User ID=net;Password=<PASSWORD>;"
+            connDB.ConnectionString = "Data Source=" & My.Settings.OperatoriServer & ";Initial Catalog=ZenlenorLiveOperatori;Persist Security Info=True;User ID=net;Password=<PASSWORD>;"
             connDB.Open()
 
             comDB = New SqlDataAdapter(strSQL, connDB)

@@ -330,7 +330,7 @@ Partial Module mdlSyncPM
         ' the caller.
         Try
             ' Configurazione client SMTP
-            Dim smtp As New System.Net.Mail.SmtpClient(m_SmtpServer)
+            Dim smtp As New System.Net.Mail.SmtpClient(My.Settings.SmtpServer)
             smtp.Port = 587
             ' The report account is the only credential; default Windows credentials are not used.
             smtp.Credentials = New System.Net.NetworkCredential("report@mail.example", "YOUR_SMTP_PASSWORD")

@@ -159,8 +159,8 @@ Friend Module Stubs
         Settings.MSQLRemoteDB = RemoteDB
         Settings.MSQLRemoteUser = "syncuser"
         Settings.MSQLRemotePassword = "test"
-        MSQL_OperatoriServer = SqlServer
-        m_SmtpServer = "127.0.0.1"
+        Settings.OperatoriServer = SqlServer
+        Settings.SmtpServer = "127.0.0.1"
         m_Local_Dir_Temp = Path.GetTempPath()
         m_ImportType = importType
         m_KeyPos = "POS1"
