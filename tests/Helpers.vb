@@ -139,6 +139,20 @@ Friend Module Stubs
         Return ImportPosMaster(m_ImportType.ToUpper())
     End Function
 
+    ''' <summary>Runs one of frmSync's worker loops (sincInitPosMaster, sincInitReport) on a
+    ''' background thread, as its timer does, until a log line starts with one of the texts.</summary>
+    Public Sub RunWorker(form As frmSync, worker As String, ParamArray logStarts() As String)
+        form.Show()
+        myForm = form
+        Dim t As New Threading.Thread(Sub() GetType(frmSync).GetMethod(worker, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, Nothing)) With {.IsBackground = True}
+        t.Start()
+        Dim until As Date = Now.AddSeconds(60)
+        While Now < until AndAlso Not form.dgLog.Rows.Cast(Of DataGridViewRow)().Any(Function(r) logStarts.Any(Function(l) CStr(r.Cells(1).Value).StartsWith(l)))
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+    End Sub
+
     Public Function Till(file As String, sql As String) As DataTable
         Using c As New SqliteConnection("Data Source=" & file)
             c.Open()

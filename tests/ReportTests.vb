@@ -6,7 +6,7 @@ Public Class ReportTests
 
     Private ReadOnly MailDir As String = Path.Combine(If(Environment.GetEnvironmentVariable("STUB_DIR"), "/tmp/eldelor-stubs"), "mail", "new")
 
-    ''' <summary>Margherita (2 kg of Mozzarella at 8 per 10 sold... 0.2 each) sold 15 times today
+    ''' <summary>Margherita (0.2 kg of Mozzarella at 8 each) sold 15 times today
     ''' and 4 times five days ago, in category PIZZE.</summary>
     Private Sub SalesData()
         ClearRemote()
@@ -50,15 +50,7 @@ Public Class ReportTests
         m_SyncTimerReportSecond = Integer.MaxValue
         Dim before As Integer = If(Directory.Exists(MailDir), Directory.GetFiles(MailDir).Length, 0)
         Using f As New frmSync
-            f.Show()
-            myForm = f
-            Dim worker As New Thread(Sub() GetType(frmSync).GetMethod("sincInitReport", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)) With {.IsBackground = True}
-            worker.Start()
-            Dim until As Date = Now.AddSeconds(60)
-            While Now < until AndAlso Not f.dgLog.Rows.Cast(Of DataGridViewRow)().Any(Function(r) CStr(r.Cells(1).Value).StartsWith("Report inviato") OrElse CStr(r.Cells(1).Value).StartsWith("Errore"))
-                Application.DoEvents()
-                Thread.Sleep(50)
-            End While
+            RunWorker(f, "sincInitReport", "Report inviato", "Errore")
             Assert.Equal("Report inviato con successo!", f.dgLog.Rows(0).Cells(1).Value)
         End Using
         Dim mail As String = File.ReadAllText(Directory.GetFiles(MailDir).OrderBy(Function(m) File.GetLastWriteTime(m)).Last())

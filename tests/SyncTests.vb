@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ''' <summary>Job 3: the periodic sync from a PosMaster or RistoQuick till.</summary>
 Public Class SyncTests
 
@@ -81,15 +79,7 @@ Public Class SyncTests
         MSQL_RemoteServer = "127.0.0.1,1"
         m_SyncTimerSecond = Integer.MaxValue
         Using f As New frmSync
-            f.Show()
-            myForm = f
-            Dim worker As New Thread(Sub() GetType(frmSync).GetMethod("sincInitPosMaster", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)) With {.IsBackground = True}
-            worker.Start()
-            Dim until As Date = Now.AddSeconds(60)
-            While Now < until AndAlso Not f.dgLog.Rows.Cast(Of DataGridViewRow)().Any(Function(r) CStr(r.Cells(1).Value) = "Errore comunicazione database Remote SQL!")
-                Application.DoEvents()
-                Thread.Sleep(50)
-            End While
+            RunWorker(f, "sincInitPosMaster", "Errore comunicazione database Remote SQL!")
             Assert.Equal("Errore comunicazione database Remote SQL!", f.dgLog.Rows(0).Cells(1).Value)
             Assert.DoesNotContain("Ultima sincronizzazione", f.lblTimeUpdate.Text)
         End Using
