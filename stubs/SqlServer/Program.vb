@@ -61,7 +61,7 @@ Module Program
             Dim text As String = File.ReadAllText(script)
             For Each batch As String In System.Text.RegularExpressions.Regex.Split(text, "^\s*GO\s*$", System.Text.RegularExpressions.RegexOptions.Multiline Or System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 For Each st As Statement In Shim.Translate(batch, Nothing)
-                    Shim.Run(conn, st, Sub(r) r.Close(), Nothing)
+                    Shim.Run(conn, st, Sub(r) r.Close())
                 Next
             Next
         End Using
@@ -295,7 +295,7 @@ Class TdsSession
                 Dim affected As Long = Shim.Run(pg, st, Sub(reader)
                                                             isSelect = True
                                                             WriteResult(reader, st.OriginalText)
-                                                        End Sub, Nothing)
+                                                        End Sub)
                 If affected >= 0 Then
                     WriteDone(doneToken, &H10 Or more, affected, If(isSelect, &HC1, 0))
                 Else

@@ -95,7 +95,7 @@ Module Shim
 
     ''' <summary>Runs one statement; calls onResult for a result set. Returns the rows affected or
     ''' returned, or -1 where SQL Server sends no count.</summary>
-    Function Run(conn As NpgsqlConnection, st As Statement, onResult As Action(Of NpgsqlDataReader), unused As Object) As Long
+    Function Run(conn As NpgsqlConnection, st As Statement, onResult As Action(Of NpgsqlDataReader)) As Long
         If st.NoOp Then Return -1
         If st.IdentityOffTable IsNot Nothing Then
             Dim t As String = st.IdentityOffTable
