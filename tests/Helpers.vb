@@ -31,7 +31,6 @@ Public Class Answerer
     Private Sub tmr_Tick(sender As Object, e As EventArgs) Handles tmr.Tick
         If steps.Count = 0 Then tmr.Stop() : Return
         Dim top As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault()
-        If Environment.GetEnvironmentVariable("ANSWER_DEBUG") IsNot Nothing Then Console.WriteLine("tick " & If(top Is Nothing, "-", top.GetType().Name & " " & Application.OpenForms.Count))
         If top IsNot Nothing AndAlso steps.Peek()(top) Then steps.Dequeue()
     End Sub
 

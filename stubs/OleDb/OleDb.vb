@@ -149,7 +149,12 @@ Namespace Global.System.Data.OleDb
         Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
             If args(0) Is Nothing OrElse args(0) Is DBNull.Value Then Return DBNull.Value
-            Return Date.Parse(Convert.ToString(args(0), Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture).Year
+            Return ToDate(args(0)).Year
+        End Function
+
+        ''' <summary>A date as the SQLite file holds it (ISO text).</summary>
+        Friend Shared Function ToDate(value As Object) As Date
+            Return Date.Parse(Convert.ToString(value, Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture)
         End Function
     End Class
 
@@ -159,8 +164,7 @@ Namespace Global.System.Data.OleDb
         Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
             If args(0) Is Nothing OrElse args(0) Is DBNull.Value Then Return DBNull.Value
-            Dim d As Date = Date.Parse(Convert.ToString(args(0), Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture)
-            Return d.ToString(CStr(args(1)), Globalization.CultureInfo.InvariantCulture)
+            Return JetYear.ToDate(args(0)).ToString(CStr(args(1)), Globalization.CultureInfo.InvariantCulture)
         End Function
     End Class
 
