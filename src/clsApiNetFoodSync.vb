@@ -471,10 +471,12 @@ Public Class clsApiNetFoodSync
             End If
 
         Catch ex As Exception
-            ' Runs off the UI thread, so the message and URL are marshalled to the form's thread
-            ' before being shown as an error.
-            frmSync.dgLog.Invoke(New SetTextLog(AddressOf frmSync.ImpostaLog), ex.Message & vbCrLf & vbCrLf & m_WebServiceUrl, True)
+            ' Runs off the UI thread, so the message and URL are marshalled to the running sync
+            ' form's thread before being shown as an error.
+            myForm.dgLog.Invoke(New SetTextLog(AddressOf myForm.ImpostaLog), ex.Message & vbCrLf & vbCrLf & m_WebServiceUrl, True)
             Return False
+        Finally
+            wc.Dispose()
         End Try
 
     End Function
@@ -496,14 +498,17 @@ Public Class clsApiNetFoodSync
 
     Private Function createPw(Optional ByVal sKey As String = "cli") As String
         Dim sPw As String = String.Empty
-        Dim bytes(2) As Byte
+        Dim bytes(11) As Byte
         Using rng As New System.Security.Cryptography.RNGCryptoServiceProvider()
             rng.GetBytes(bytes)
         End Using
         ' Each random byte is reduced to a digit from 1 to 9. For bytes 200, 17 and 9 the
-        ' remainders are 2, 8 and 0, so the result is "cli391". That gives only 729 possible
-        ' passwords per key.
-        sPw = sKey.ToLower & ((bytes(0) Mod 9) + 1).ToString & ((bytes(1) Mod 9) + 1).ToString & ((bytes(2) Mod 9) + 1).ToString
+        ' remainders are 2, 8 and 0, so the result starts "cli391"; twelve digits give 9^12
+        ' possible passwords per key.
+        sPw = sKey.ToLower
+        For Each b As Byte In bytes
+            sPw &= ((b Mod 9) + 1).ToString
+        Next
         Return sPw
     End Function
 
@@ -513,9 +518,8 @@ Public Class clsApiNetFoodSync
     Public Function convertBooltoInt(sValue As Object) As Integer
         Dim sRet As Integer = 0
         On Error Resume Next
-        If sValue = True Then
-            sRet = 1
-        End If
+        ' A value that cannot be compared leaves 0.
+        sRet = If(sValue = True, 1, 0)
         Return sRet
     End Function
 

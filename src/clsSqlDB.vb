@@ -92,19 +92,21 @@ Public Class clsSqlDB
         Booleano = 4
     End Enum
 
-    ''' <summary>Restituisce l'id con il valore massimo presente nella tabella</summary>
+    ''' <summary>Restituisce l'id dell'ultimo inserimento di questa connessione</summary>
     Private Function getIdMax() As Long
 
+        ' @@IDENTITY is the identity value of this session's last insert, so a row that another
+        ' session inserts meanwhile is never taken for ours.
         Dim sql_command As New SqlCommand
         sql_command.Connection = sql_connection
-        sql_command.CommandText = "SELECT max(id_sys) as IdMax FROM " & sql_table
+        sql_command.CommandText = "SELECT @@IDENTITY as IdMax"
         Dim Reader As SqlDataReader
         Reader = sql_command.ExecuteReader
 
         If Reader.Read = True Then
             Dim IdMax As Long
-            ' MAX over an empty table yields DBNull, which cannot become Long; this runs only
-            ' after an insert succeeds, so at least one row exists.
+            ' With no insert yet @@IDENTITY is DBNull, which cannot become Long; this runs only
+            ' after an insert succeeds.
             IdMax = Reader.Item("IdMax")
             Reader.Close()
             sql_command.Dispose()
@@ -190,9 +192,9 @@ Public Class clsSqlDB
     ''' <remarks>Funziona solo su SQLSERVER</remarks>
     Public Sub sqlSetImage(ByVal strNomeCampoImage As String, ByVal strFileImage As String)
 
-        ' Any failure here, such as a missing file, unreadable picture or SQL error, is skipped
-        ' and the next statement runs; no error number or description is recorded.
-        On Error Resume Next
+        ' Any failure here, such as a missing file, unreadable picture or SQL error, stops the
+        ' update and is recorded in the error number and description.
+        On Error GoTo ErrHandler
 
         Dim fs As FileStream
         ' Open file and get binary data
@@ -206,7 +208,7 @@ Public Class clsSqlDB
         fs.Close()
 
         ' The row is chosen by id_sys = sql_id, so this must follow sqlInsert, which sets sql_id
-        ' to the highest id_sys, or sqlSetWhere, which sets it to the last condition value.
+        ' to the id_sys it inserted, or sqlSetWhere, which sets it to the last condition value.
         Dim strSQL As String = "UPDATE " & sql_table & " SET " & strNomeCampoImage & "=@Logo WHERE id_sys=@IdSys"
 
         Dim sql_command As New SqlCommand(strSQL, sql_connection)
@@ -215,7 +217,11 @@ Public Class clsSqlDB
         sql_command.Parameters.AddWithValue("@IdSys", If(sql_id, String.Empty))
         sql_command.ExecuteNonQuery()
         sql_command.Dispose()
+        Exit Sub
 
+ErrHandler:
+        sql_ErrorNumber = Err.Number
+        sql_ErrorDescription = Err.Description
     End Sub
 
     ''' <summary>Imposta una condizione sql (WHERE) in abbinamento ad un update </summary>
@@ -335,9 +341,9 @@ Public Class clsSqlDB
         sql_command.Dispose()
 
         'Reset campi di compilazione
-        colField = Nothing
-        colFieldValue = Nothing
-        colFieldParam = Nothing
+        colField = New Collection
+        colFieldValue = New Collection
+        colFieldParam = New Dictionary(Of String, Object)
 
         'Reset Codice Inserito 
         sql_id = getIdMax()
@@ -392,7 +398,7 @@ ErrHandler:
 
         If bolForceId Then
             ' Per aggiornamento forzato manuale dell'ID
-            strSQL = "SET identity_update" & sql_table & " ON;" & vbCrLf & strSQL & ";" & vbCrLf & "SET identity_update " & sql_table & " OFF" & vbCrLf
+            strSQL = "SET identity_insert " & sql_table & " ON;" & vbCrLf & strSQL & ";" & vbCrLf & "SET identity_insert " & sql_table & " OFF" & vbCrLf
         End If
 
         'Richiamo funzione di update
@@ -440,11 +446,11 @@ ErrHandler:
         Dim parameterSet As EncoderParameters = New EncoderParameters(1)
         parameterSet.Param(0) = New EncoderParameter(Encoder.Quality, quality)
 
-        ' A failed save is swallowed: no file is written and nothing is reported.
+        ' A failed save is passed on to the caller.
         Try
             img.Save(fileName, GetCodecInfo("image/jpeg"), parameterSet)
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -463,8 +469,7 @@ ErrHandler:
         Dim i As Integer
         Dim Memory As System.IO.MemoryStream
 
-        ' On any failure the stream is returned as it stands, so input that is not a picture
-        ' yields an empty array.
+        ' Input that is not a picture throws to the caller, so no empty image is stored.
         Try
             Memory = New System.IO.MemoryStream
             Memory.Write(oImage, 0, oImage.Length)
@@ -477,7 +482,7 @@ ErrHandler:
             oSecondImage = Bitmap.FromStream(oResult)
             Memory.Close()
         Catch exAny As Exception
-
+            Throw
         End Try
 
         Return oResult.ToArray
@@ -512,6 +517,7 @@ ErrHandler:
         g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
 
         g.DrawImage(imgOriginal, New Rectangle(0, 0, nMaxWidth, yNewHeight))
+        g.Dispose()
 
         Return CType(bmpResized, Image)
     End Function

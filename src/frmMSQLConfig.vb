@@ -44,6 +44,13 @@ Public Class frmMSQLConfig
         txtPathApp.Text = My.Settings.MSQLServer
         txtFileTraining.Text = My.Settings.FileTraining
 
+        ' Going from -1 to 0 always raises cmbVersione_SelectedIndexChanged, which writes the
+        ' version's preset server, user and password; the saved values read below replace them,
+        ' and the presets stay only for fields never saved. A saved index outside 0-3 throws, and
+        ' On Error Resume Next then leaves index 0.
+        cmbVersione.SelectedIndex = 0
+        cmbVersione.SelectedIndex = Val(My.Settings.MSQLVersion)
+
         txtRemoteServer.Text = My.Settings.MSQLRemoteServer
         txtRemoteUser.Text = My.Settings.MSQLRemoteUser
         txtRemotePassword.Text = My.Settings.MSQLRemotePassword
@@ -159,13 +166,6 @@ Public Class frmMSQLConfig
         If txtRemotePassword.Text = String.Empty Then
             txtRemotePassword.Text = "<REMOTE_PASSWORD_1>"
         End If
-        ' Going from -1 to 0 always raises cmbVersione_SelectedIndexChanged. That handler rewrites
-        ' server, user and password with the preset for the version, so the values read at 914-916
-        ' and the defaults above are replaced. A saved index outside 0-3 throws, and On Error
-        ' Resume Next then leaves index 0.
-        cmbVersione.SelectedIndex = 0
-        cmbVersione.SelectedIndex = Val(My.Settings.MSQLVersion)
-
         ' The operators import is offered only for version index 1. For any other version it is
         ' hidden and cleared.
         If cmbVersione.SelectedIndex = 1 Then
@@ -418,11 +418,10 @@ Public Class frmMSQLConfig
     End Sub
 
     ''' <summary>
-    ''' This also handles the two report combos. Changing the report options after load resets the
-    ''' remote server, user and password to the preset for the current version, including anything
-    ''' typed after Alt+F12. During load cmbVersione is still -1, so no branch runs.
+    ''' Choosing a version resets the remote server, user and password to its preset, including
+    ''' anything typed after Alt+F12.
     ''' </summary>
-    Private Sub cmbVersione_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbInviaReport.SelectedIndexChanged, cmbVersione.SelectedIndexChanged, cmbTipoRepot.SelectedIndexChanged
+    Private Sub cmbVersione_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbVersione.SelectedIndexChanged
         If cmbVersione.SelectedIndex = 0 Then
             txtRemoteServer.Text = "203.0.113.10,1793"
             txtRemoteServer.PasswordChar = "*"

@@ -188,7 +188,7 @@ Partial Class frmSync
         Me.IconLog.Name = "IconLog"
         Me.IconLog.ReadOnly = True
         Me.IconLog.Resizable = System.Windows.Forms.DataGridViewTriState.[True]
-        Me.IconLog.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.Automatic
+        Me.IconLog.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
         Me.IconLog.Width = 40
         '
         'lblLog

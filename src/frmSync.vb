@@ -24,7 +24,7 @@ Public Class frmSync
         If MSQL_RemoteServer = String.Empty Or m_ImportType = String.Empty Then
             frmMSQLConfig.ShowDialog()
             frmMSQLConfig.Dispose()
-            If MSQL_Server = String.Empty Or m_ImportType = String.Empty Then
+            If MSQL_RemoteServer = String.Empty Or m_ImportType = String.Empty Then
                 MsgBox("Attenzione, nessuna configurazione per il software, riavviare il programma.", MsgBoxStyle.Exclamation)
                 niNetBar.Dispose()
                 End
@@ -143,8 +143,8 @@ Public Class frmSync
 
             If OpenConnectionPosMaster(m_ImportType.ToUpper) = False Then
                 bOkLocal = False
-                eventSetIcon(4)
                 eventSetLog("Errore comunicazione database PosMaster!")
+                eventSetIcon(4)
             Else
                 ' The remote server is tried only after the local database opens. Either failure
                 ' skips the import for this pass.
@@ -167,7 +167,8 @@ Public Class frmSync
 
             End If
 
-            eventSetIcon(1)
+            ' A failed connection keeps the stop icon until the next pass.
+            If bOkRemoto = True And bOkLocal = True Then eventSetIcon(1)
 
             ' Thread.Sleep takes milliseconds, so m_SyncTimerSecond is read as milliseconds.
             Threading.Thread.Sleep(CInt(m_SyncTimerSecond))

@@ -55,7 +55,7 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
 
     'CODICE ACCESSO CAMBIO RAPIDO
     Public m_AppZenlenor As Boolean = True
-    Public m_AppPassword As String = "5151"
+    Public m_AppPassword As String = My.Settings.AppPassword
 
     ''' <summary>
     ''' The single-instance check runs before anything else; temp and log folders are created before
@@ -154,6 +154,7 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
             connDB.Dispose()
 
         Catch ex As Exception
+            connDB.Dispose()
 
             If bolError = True Then
                 MsgBox(ex.Message & vbCrLf & vbCrLf & strSQL, MsgBoxStyle.Critical)
@@ -192,7 +193,7 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
             connDB.Dispose()
 
         Catch ex As Exception
-
+            connDB.Dispose()
         End Try
 
         Return nRowCount
@@ -230,7 +231,7 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
             connDB.Dispose()
 
         Catch ex As Exception
-
+            connDB.Dispose()
         End Try
 
         Return nID
@@ -330,7 +331,8 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
         comDB.CommandText = "SELECT * FROM " & sTable & " WHERE " & sFieldSearch & "='" & sFieldSearchValue & "'"
         rstDB = comDB.ExecuteReader()
 
-        If rstDB.Read() Then
+        ' A failed open or query leaves no reader, which counts as no match.
+        If rstDB IsNot Nothing AndAlso rstDB.Read() Then
 
             sFieldDataText = rstDB.Item(sFieldDataField).ToString
 
@@ -630,7 +632,7 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
 
                 ' Numeric columns are written with a dot decimal separator, e.g. 12,5 becomes
                 ' '12.5'; an empty value, including DBNull, becomes Null.
-                If oColumn.DataType.Name = "Decimal" Or oColumn.DataType.Name = "Float" Or oColumn.DataType.Name = "Double" Then
+                If oColumn.DataType.Name = "Decimal" Or oColumn.DataType.Name = "Single" Or oColumn.DataType.Name = "Double" Then
                     If orw.Item(oColumn).ToString <> String.Empty Then
                         sSQLInsert &= "'" & orw.Item(oColumn).ToString.Replace(",", ".") & "',"
                     Else
@@ -653,12 +655,13 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
             sSQLInsert = Mid(sSQLInsert, 1, sSQLInsert.Length - 1)
             sSQLInsert &= ")" & vbCrLf
 
-            'Aggiorno stato GUID per non ripetere riga
-            ExecuteQuery("UPDATE " & sTableName & " SET GuidCloud='" & Guid.NewGuid.ToString & "' WHERE id_sys=" & orw.Item("id_sys").ToString)
-
             ' ExecuteQuery does not close a connection passed to it, so connRemoteDB stays open
-            ' for the next row and is disposed only after the loop.
-            ExecuteQuery(sSQLInsert, True, connRemoteDB)
+            ' for the next row and is disposed only after the loop. The row is stamped only once
+            ' its insert succeeded, so a failed row is tried again.
+            If ExecuteQuery(sSQLInsert, True, connRemoteDB) Then
+                'Aggiorno stato GUID per non ripetere riga
+                ExecuteQuery("UPDATE " & sTableName & " SET GuidCloud='" & Guid.NewGuid.ToString & "' WHERE id_sys=" & orw.Item("id_sys").ToString)
+            End If
 
             SetRemoteLog("Remote Add Row (" & orw.Item("id_sys").ToString & ") " & sTableName & Now.ToString)
 
@@ -691,9 +694,9 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
 
     Public Function AccessGetAut(ByVal sKey As String, ByVal sValue As String) As Integer
 
-        ' Case-insensitive substring test for the key followed by ";", e.g. key "adm" in
-        ' "USER;ADM;" returns 1; a key that is the tail of another entry also matches.
-        If sValue.ToUpper.Contains(sKey.ToUpper & ";") Then
+        ' Case-insensitive test for the whole entry, e.g. key "adm" in "USER;ADM;" returns 1 and
+        ' in "USER;XADM;" returns 0.
+        If (";" & sValue.ToUpper).Contains(";" & sKey.ToUpper & ";") Then
             Return 1
 
         Else
@@ -727,6 +730,7 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
             connDB.Dispose()
 
         Catch ex As Exception
+            connDB.Dispose()
 
             If bolError = True Then
                 MsgBox(ex.Message & vbCrLf & vbCrLf & strSQL, MsgBoxStyle.Critical)

@@ -88,7 +88,10 @@ Partial Module mdlSyncPM
                            "WHERE CodiceOperatore='" & aRow("GuidCloud").ToString.Replace("'", "''") & "'"
             End If
 
-            Dim result As Boolean = ExecuteAccessQuery(cSQL, oConnPM, False)
+            ' Reset per row first, so a row whose write throws is never stamped with the result of
+            ' the row before.
+            Dim result As Boolean = False
+            result = ExecuteAccessQuery(cSQL, oConnPM, False)
 
             If result Then
                 ' The row is stamped only after the till write succeeded, so a failed row keeps an
@@ -333,7 +336,8 @@ Partial Module mdlSyncPM
             Dim smtp As New System.Net.Mail.SmtpClient(My.Settings.SmtpServer)
             smtp.Port = 587
             ' The report account is the only credential; default Windows credentials are not used.
-            smtp.Credentials = New System.Net.NetworkCredential("report@mail.example", "YOUR_SMTP_PASSWORD")
+            ' Its password comes from the SmtpPassword setting.
+            smtp.Credentials = New System.Net.NetworkCredential("report@mail.example", My.Settings.SmtpPassword)
             smtp.EnableSsl = False
             smtp.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
 
@@ -353,6 +357,9 @@ Partial Module mdlSyncPM
 
             ' Invio messaggio
             smtp.Send(mail)
+            ' Releases the attachment's file and the connection.
+            mail.Dispose()
+            smtp.Dispose()
             myForm.eventSetLog("Report inviato con successo!")
 
         Catch ex As Exception

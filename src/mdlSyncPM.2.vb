@@ -26,6 +26,7 @@ Partial Module mdlSyncPM
         Dim dtRemotePrinters As DataTable = getDataTable("SELECT * FROM STAMPANTI", "Table", False)
 
         Dim dtBarcode As DataTable = getAccessDataTable(oConn, "SELECT * FROM Barcode", False)
+        Dim dtRemoteBarcode As DataTable = getDataTable("SELECT * FROM Articoli_Barcode", "Table", False)
 
         ' The inner join drops articles whose department is missing, and the filter skips articles
         ' without a department or with an empty DescrizioneB.
@@ -102,10 +103,11 @@ Partial Module mdlSyncPM
                 mySql.sqlSetField("categoria", DrR(0).Item("Descrizione").ToString, clsSqlDB.sqlTipoDati.Testo)
             Else
 
-                ' VARIE is created at most once per call, only while its id is still 0. The table
-                ' is reloaded so later Select calls see the new category.
+                ' VARIE is looked up, and created only when missing, once per call. The table is
+                ' reloaded so later Select calls see the new category.
                 If idCategoriaVarie = 0 Then
-                    idCategoriaVarie = AddCategoryNew("VARIE", 0, 999)
+                    idCategoriaVarie = getCategoriaFromName("VARIE", True)
+                    If idCategoriaVarie = 0 Then idCategoriaVarie = AddCategoryNew("VARIE", 0, 999)
                     dtRemoteCategorie = getDataTable("SELECT * FROM CATEGORIE", "Table", False)
                 End If
                 idCategoriaNewReparto = getCategoriaFromName(dR.Item("reparto").ToString, False)
@@ -194,8 +196,8 @@ Partial Module mdlSyncPM
             mySql.sqlSetField("ControllaPrezzoZero", False, clsSqlDB.sqlTipoDati.Booleano)
             'TipoScadenza
             mySql.sqlSetField("TipoScadenza", 0, clsSqlDB.sqlTipoDati.Numerico)
-            'GuidArticolo
-            mySql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
+            'GuidArticolo, given once when the article is first written and kept by later updates
+            If dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'").Length = 0 Then mySql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
             ' Value 1 keeps the article's own colours. Any other value uses the department colours
             ' taken from the join aliases.
             If dR.Item("ColorePersonalizzato").ToString = 1 Then
@@ -211,7 +213,7 @@ Partial Module mdlSyncPM
             Else
                 ' Matching on reimport uses GuidCloud, which holds the Access Codice set above, so
                 ' that field must keep its value between runs.
-                Dim dRarticoli() As DataRow = dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString & "'")
+                Dim dRarticoli() As DataRow = dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'")
                 If dRarticoli.Length = 0 Then
                     ' PrezzoA is set to 0 only for articles newly inserted during reimport.
                     ' Updates leave the stored value untouched.
@@ -225,8 +227,9 @@ Partial Module mdlSyncPM
 
 
             ' Read before the error check, so extra barcodes are written even when the insert or
-            ' update reported an error.
-            Dim idArt As Long = mySql.sqlID
+            ' update reported an error. An updated article keeps its remote id_sys.
+            Dim dRart() As DataRow = dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'")
+            Dim idArt As Long = If(dRart.Length > 0, CLng(dRart(0).Item("id_sys")), mySql.sqlID)
 
             If mySql.sqlErrorNumber <> 0 Then
                 myForm.eventSetLog(Now & " - Errore " & mySql.sqlErrorDescription)
@@ -234,7 +237,7 @@ Partial Module mdlSyncPM
 
             ' Starts at 1 because the first matching barcode already went into the barcode field.
             ' With zero or one match no extra rows are written, and every extra row carries
-            ' quantity 1 because of the filter.
+            ' quantity 1 because of the filter. A barcode already in the remote table is skipped.
             For I As Integer = 1 To dRS.Length - 1
                 Dim mysqlB As New clsSqlDB
                 mysqlB.sqlConnection = connRemoteDB
@@ -242,7 +245,7 @@ Partial Module mdlSyncPM
                 mysqlB.sqlSetField("id_art", idArt, clsSqlDB.sqlTipoDati.Numerico)
                 mysqlB.sqlSetField("barcode", dRS(I).Item("barcode").ToString.ToUpper, clsSqlDB.sqlTipoDati.Testo)
                 mysqlB.sqlSetField("quantita", dRS(I).Item("quantita").ToString.ToUpper, clsSqlDB.sqlTipoDati.Numerico)
-                mysqlB.sqlInsert(False)
+                If dtRemoteBarcode.Select("barcode='" & dRS(I).Item("barcode").ToString.ToUpper.Replace("'", "''") & "'").Length = 0 Then mysqlB.sqlInsert(False)
             Next
 
             myForm.eventSetIcon(2)
@@ -255,6 +258,7 @@ Partial Module mdlSyncPM
         dtRemoteCategorie.Dispose()
         dtRemotePrinters.Dispose()
         dtLocalArticoli.Dispose()
+        dtRemoteBarcode.Dispose()
 
     End Function
 
@@ -300,6 +304,9 @@ Partial Module mdlSyncPM
 
         mySql.sqlSetField("Telefono", "+39 000 0000000", clsSqlDB.sqlTipoDati.Testo)
         mySql.sqlSetField("Email", "info@supporto.example", clsSqlDB.sqlTipoDati.Testo)
+
+        ' The support administrator is written once, before the operators.
+        If dtLocalUtenti.Select("id_sys=999").Length = 0 Then mySql.sqlInsert(True)
 
         For Each dR As DataRow In dtArticoli.Rows
 

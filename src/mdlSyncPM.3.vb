@@ -55,9 +55,9 @@ Partial Module mdlSyncPM
             ' Lines are upper-cased before matching, so keys match in any case and every stored
             ' value is upper case.
             strTemp = mRow(0).ToString.ToUpper
-            ' Only the first line containing "LOCALE;" sets the name. For the other keys, the last
-            ' matching line wins.
-            If (strTemp.Contains("LOCALE;")) And sLocale = String.Empty Then
+            ' Only the first line starting with "LOCALE;" sets the name, so INDIRIZZOLOCALE; and the
+            ' other keys never do. For the other keys, the last matching line wins.
+            If (strTemp.StartsWith("LOCALE;")) And sLocale = String.Empty Then
                 sLocale = Replace(strTemp, "LOCALE;", "")
                 ' A blank value is replaced with a placeholder so the remote field is never empty.
                 If sLocale.Trim = String.Empty Then sLocale = "XXXXXXXXXX"
@@ -136,6 +136,7 @@ Partial Module mdlSyncPM
         Else
             db.sqlInsert(False)
         End If
+        If db.sqlErrorNumber <> 0 Then myForm.eventSetLog(Now & " - Errore " & db.sqlErrorDescription)
 
         myForm.eventSetLog(Now & " - Fine Importazione Tabella " & strNomeTabella)
 
@@ -149,12 +150,13 @@ Partial Module mdlSyncPM
         Dim strNomeTabella As String = "Stampanti"
         Dim iCounter As Integer = 0
         Dim dtTempSTP As DataTable = getAccessDataTable(oConn, "SELECT * FROM Uscite", False)
+        Dim dtRemoteSTP As DataTable = getDataTable("SELECT * FROM Stampanti", "Table", False)
         'Gestione Errore
         On Error Resume Next
 
 
-        ' Once Stampanti holds any row, every output goes through an update matched on GuidCloud
-        ' instead of an insert.
+        ' Once Stampanti holds any row, an output already there is updated, matched on GuidCloud,
+        ' and a new one is inserted.
         If getDataTableCount("Stampanti", "") > 0 Then bolReImport = True
 
         myForm.eventSetLog(Now & " - Importazione Tabella " & strNomeTabella)
@@ -181,7 +183,7 @@ Partial Module mdlSyncPM
 
             db.sqlSetField("Note", "", clsSqlDB.sqlTipoDati.Testo)
 
-            If bolReImport = False Then
+            If bolReImport = False OrElse dtRemoteSTP.Select("GuidCloud='" & mRow("IdUscita").ToString & "'").Length = 0 Then
                 db.sqlInsert(False)
             Else
                 db.sqlSetWhere("GuidCloud", mRow("IdUscita").ToString, clsSqlDB.sqlTipoDati.Testo)
@@ -195,6 +197,7 @@ Partial Module mdlSyncPM
         myForm.eventSetLog(Now & " - Fine Importazione Tabella " & strNomeTabella)
 
         dtTempSTP.Dispose()
+        dtRemoteSTP.Dispose()
 
         Return Nothing
 
@@ -203,11 +206,12 @@ Partial Module mdlSyncPM
         Dim db As New clsSqlDB
         Dim iCounter As Integer = 0
         Dim dtTemp As DataTable = getAccessDataTable(oConn, "SELECT * FROM Listini", False)
+        Dim dtRemote As DataTable = getDataTable("SELECT * FROM Causali WHERE Tipo='LIS-VEN'", "Table", False)
         'Gestione Errore
         On Error Resume Next
 
-        ' Price lists are stored as Causali rows of Tipo 'LIS-VEN'. Any existing row of that type
-        ' switches every list to an update by GuidCloud.
+        ' Price lists are stored as Causali rows of Tipo 'LIS-VEN'. Once there is any row of that
+        ' type, a list already there is updated by GuidCloud and a new one is inserted.
         If getDataTableCount("Causali", "WHERE Tipo='LIS-VEN'") > 0 Then bolReImport = True
 
         myForm.eventSetLog(Now & " - Importazione Tabella Listini ")
@@ -225,7 +229,7 @@ Partial Module mdlSyncPM
             db.sqlSetField("stato", "A", clsSqlDB.sqlTipoDati.Testo)
             db.sqlSetField("GuidCloud", mRow("IDListino").ToString, clsSqlDB.sqlTipoDati.Testo)
 
-            If bolReImport = False Then
+            If bolReImport = False OrElse dtRemote.Select("GuidCloud='" & mRow("IDListino").ToString & "'").Length = 0 Then
                 db.sqlInsert(False)
             Else
                 db.sqlSetWhere("GuidCloud", mRow("IDListino").ToString, clsSqlDB.sqlTipoDati.Testo)
@@ -238,6 +242,7 @@ Partial Module mdlSyncPM
         myForm.eventSetLog(Now & " - Fine Importazione Tabella Listini")
 
         dtTemp.Dispose()
+        dtRemote.Dispose()
 
         Return Nothing
 
@@ -436,8 +441,8 @@ Partial Module mdlSyncPM
                     db.sqlSetField("Visibile", True, clsSqlDB.sqlTipoDati.Booleano)
                     ' On a first import, a numeric table code is also written as id_sys, and a
                     ' non-numeric code is inserted without it. When Tavoli already had rows, a
-                    ' code found in the snapshot is updated only if it is numeric; otherwise
-                    ' nothing is written.
+                    ' numeric code is found in the snapshot by id_sys and updated, and a
+                    ' non-numeric one by its code, and then nothing is written.
                     If bolMultiSala = False Then
                         If IsNumeric(sCodTavoli) Then
                             db.sqlSetField("id_sys", sCodTavoli, clsSqlDB.sqlTipoDati.Numerico)
@@ -446,7 +451,7 @@ Partial Module mdlSyncPM
                             db.sqlInsert(False)
                         End If
                     Else
-                        Dim dtTAVOLIXR As DataRow() = dtTAvoliX.Select("id_sys='" & sCodTavoli & "'")
+                        Dim dtTAVOLIXR As DataRow() = dtTAvoliX.Select(If(IsNumeric(sCodTavoli), "id_sys='" & sCodTavoli & "'", "codice='" & sCodTavoli.Replace("'", "''") & "'"))
                         If dtTAVOLIXR.Length = 0 Then
                             If IsNumeric(sCodTavoli) Then
                                 db.sqlSetField("id_sys", sCodTavoli, clsSqlDB.sqlTipoDati.Numerico)

@@ -82,6 +82,7 @@ Partial Module mdlSyncPM
 
         dt.Dispose()
         dt_dest.Dispose()
+        ImportPosMasterClienti = True
     End Function
 
     Private Function ImportPosMasterPagamenti(ByRef oConn As OleDb.OleDbConnection, Optional bolReImport As Boolean = False) As Boolean
@@ -157,6 +158,7 @@ Partial Module mdlSyncPM
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sqlTable)
 
         dt.Dispose()
+        ImportPosMasterPagamenti = True
     End Function
 
 #End Region

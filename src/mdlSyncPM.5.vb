@@ -68,7 +68,7 @@ Partial Module mdlSyncPM
             Dim ImportoCalcolato As Decimal = 0
             Dim strTipoDocumento As String = String.Empty
             'Mi salvo il codice per effettuare l'importazione una sola volta
-            strCodice = CDate(oRowTesta("Data").ToString).ToString("ddMMyyhhmmss") & "_" & oRowTesta("NumeroDocumento").ToString
+            strCodice = CDate(oRowTesta("Data").ToString).ToString("ddMMyyHHmmss") & "_" & oRowTesta("NumeroDocumento").ToString
             If collCodici.Contains(strCodice) = False Then
                 collCodici.Add(strCodice, strCodice)
                 ' This counts unique receipts, while the total shown counts every pending row,
@@ -127,9 +127,9 @@ Partial Module mdlSyncPM
                 End If
                 oDB.sqlSetField("Totale", ImportoDocumento, clsSqlDB.sqlTipoDati.Numerico)
                 If lngNumeroChiusuraCassa = 0 Then
-                    ' The date parts are joined without padding, e.g. 5 March 2022 gives 202235
-                    ' and 15 December 2022 gives 20221215.
-                    oDB.sqlSetField("ChiusuraCassa", CDate(oRowTesta("Data")).Year & CDate(oRowTesta("Data")).Month & CDate(oRowTesta("Data")).Day, clsSqlDB.sqlTipoDati.Numerico)
+                    ' The date as yyyyMMdd, e.g. 5 March 2022 gives 20220305 and 15 December 2022
+                    ' gives 20221215.
+                    oDB.sqlSetField("ChiusuraCassa", CDate(oRowTesta("Data")).ToString("yyyyMMdd"), clsSqlDB.sqlTipoDati.Numerico)
                 Else
                     oDB.sqlSetField("ChiusuraCassa", lngNumeroChiusuraCassa, clsSqlDB.sqlTipoDati.Numerico)
                 End If

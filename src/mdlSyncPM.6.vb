@@ -120,9 +120,9 @@ Partial Module mdlSyncPM
                 Dim strID As String = String.Empty
 
                 ' Deduplication key is the document timestamp plus the document number. For
-                ' example, 05/03/2024 13:45:10 with number 12 gives "050324014510_12", since hh is
-                ' the 12-hour clock. Only the first row per key in this run is imported.
-                strID = CDate(DocTest_PosMaster("Data").ToString).ToString("ddMMyyhhmmss") & "_" & DocTest_PosMaster("NumeroDocumento").ToString
+                ' example, 05/03/2024 13:45:10 with number 12 gives "050324134510_12". Only the
+                ' first row per key in this run is imported.
+                strID = CDate(DocTest_PosMaster("Data").ToString).ToString("ddMMyyHHmmss") & "_" & DocTest_PosMaster("NumeroDocumento").ToString
                 If (Not aggtivy.Contains(strID)) Then
 
                     aggtivy.Add(strID, strID)
@@ -211,9 +211,8 @@ Partial Module mdlSyncPM
 
                     'verifica chiusura
                     If lngNumeroChiusura = 0 Then
-                        ' The parts are concatenated without zero padding. For example, 5 March
-                        ' 2024 gives 202435.
-                        sqlDB.sqlSetField("ChiusuraCassa", CDate(DocTest_PosMaster("Data")).Year & CDate(DocTest_PosMaster("Data")).Month & CDate(DocTest_PosMaster("Data")).Day, clsSqlDB.sqlTipoDati.Numerico)
+                        ' The date as yyyyMMdd. For example, 5 March 2024 gives 20240305.
+                        sqlDB.sqlSetField("ChiusuraCassa", CDate(DocTest_PosMaster("Data")).ToString("yyyyMMdd"), clsSqlDB.sqlTipoDati.Numerico)
                     Else
                         sqlDB.sqlSetField("ChiusuraCassa", lngNumeroChiusura, clsSqlDB.sqlTipoDati.Numerico)
                     End If
@@ -410,6 +409,8 @@ Partial Module mdlSyncPM
                             sqlDB.sqlUpdate(False)
                         End If
 
+                        ' The voucher part is the line sum less the document amount, both signed as
+                        ' stored, so a cancelled document gives a negative voucher part.
                         If dblBuoniPasto > 0 And dblABUONO > 0 Then
 
                             sqlDB = New clsSqlDB
@@ -417,7 +418,7 @@ Partial Module mdlSyncPM
                             sqlDB.sqlTable = "Documenti_Pagamenti"
                             sqlDB.sqlSetField("id_doc", id_doc, clsSqlDB.sqlTipoDati.Numerico)
                             sqlDB.sqlSetField("CodicePagamento", lngTipoPagamento, clsSqlDB.sqlTipoDati.Testo)
-                            sqlDB.sqlSetField("Importo", aggTotaleRiga - Math.Abs(dblBuoniPasto), clsSqlDB.sqlTipoDati.Numerico)
+                            sqlDB.sqlSetField("Importo", aggTotaleRiga - TotaleRiga, clsSqlDB.sqlTipoDati.Numerico)
                             sqlDB.sqlSetField("Ticket", 1, clsSqlDB.sqlTipoDati.Numerico)
                             sqlDB.sqlSetField("TicketQnt", 1, clsSqlDB.sqlTipoDati.Numerico)
 
@@ -436,7 +437,7 @@ Partial Module mdlSyncPM
                             sqlDB.sqlTable = "Documenti_Pagamenti"
                             sqlDB.sqlSetField("id_doc", id_doc, clsSqlDB.sqlTipoDati.Numerico)
                             sqlDB.sqlSetField("CodicePagamento", lngTipoPagamento, clsSqlDB.sqlTipoDati.Testo)
-                            sqlDB.sqlSetField("Importo", aggTotaleRiga - Math.Abs(dblBuoniPasto), clsSqlDB.sqlTipoDati.Numerico)
+                            sqlDB.sqlSetField("Importo", aggTotaleRiga - TotaleRiga, clsSqlDB.sqlTipoDati.Numerico)
                             sqlDB.sqlInsert(False)
 
                         Else
@@ -500,6 +501,8 @@ Partial Module mdlSyncPM
         Rec_POSMASTER.Dispose()
         Rec_DB_ITEM_CORPO.Dispose()
         Rec_Reparti.Dispose()
+
+        Return True
 
     End Function
 

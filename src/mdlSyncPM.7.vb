@@ -36,10 +36,10 @@ Partial Module mdlSyncPM
         ' The newest logged cancellation of this run type becomes the lower bound. It is cut to
         ' minute precision to match the filter below.
         If dt_external_file_process.Rows.Count > 0 Then data_ultimo_file_processato = CDate(dt_external_file_process.Rows(0)("data_cancellazione").ToString).ToString("dd/MM/yyyy HH:mm")
-        ' The filter compares text formatted as dd/MM/yyyy HH:mm, not date values. Only documents
-        ' cancelled in a later minute than the last logged one are selected.
+        ' The filter compares text formatted as yyyy/MM/dd HH:mm, whose text order is the date
+        ' order. Only documents cancelled in a later minute than the last logged one are selected.
         sqlQuery = "SELECT * FROM DocumentiTesta WHERE (DocumentiTesta.Trasferito=1) " &
-            "AND (DocumentiTesta.Cancellato <> '') AND Format(DocumentiTesta.DataCancellazione,'dd/MM/yyyy HH:mm') > '" & CDate(data_ultimo_file_processato).ToString("dd/MM/yyyy HH:mm") & "'"
+            "AND (DocumentiTesta.Cancellato <> '') AND Format(DocumentiTesta.DataCancellazione,'yyyy/MM/dd HH:mm') > '" & CDate(data_ultimo_file_processato).ToString("yyyy/MM/dd HH:mm") & "'"
         sqlQuery = sqlQuery & " ORDER BY Data, NumeroDocumento, IdChiusura"
         Dim dtr As DataTable = getAccessDataTable(oConn, sqlQuery, False)
         ' Uses the same transferred/cancelled/date filter as the header query, so every line
@@ -49,7 +49,7 @@ Partial Module mdlSyncPM
                                                             " FROM DocumentiCorpo " &
                                                             " INNER JOIN DocumentiTesta On DocumentiTesta.IDChiusura=DocumentiCorpo.IDChiusura " &
                                                             " WHERE (DocumentiTesta.Trasferito = 1) " &
-                                                            " AND (DocumentiTesta.Cancellato <> '') AND Format(DocumentiTesta.DataCancellazione,'dd/MM/yyyy HH:mm') > '" & CDate(data_ultimo_file_processato).ToString("dd/MM/yyyy HH:mm") & "' " &
+                                                            " AND (DocumentiTesta.Cancellato <> '') AND Format(DocumentiTesta.DataCancellazione,'yyyy/MM/dd HH:mm') > '" & CDate(data_ultimo_file_processato).ToString("yyyy/MM/dd HH:mm") & "' " &
                                                             " AND (Tipo<>2) And (Tipo <> 5) And (Tipo <> 18) " &
                                                            " AND (DescrizioneB<>'Sub Totale')", False)
         Dim dtr_reparti As DataTable = getAccessDataTable(oConnBase, "SELECT * FROM Reparti", False)
@@ -74,9 +74,9 @@ Partial Module mdlSyncPM
                 Dim TipoCancellazione As String = String.Empty
 
                 ' Duplicate key for a header. Date 05/03/24 14:30:15 with number 7 gives
-                ' "050324023015_7", because hh is the 12-hour clock. Rows whose key is already in
-                ' the collection are skipped entirely.
-                Dim chiaveDocumento As String = CDate(r("Data").ToString).ToString("ddMMyyhhmmss") & "_" & r("NumeroDocumento").ToString
+                ' "050324143015_7". Rows whose key is already in the collection are skipped
+                ' entirely.
+                Dim chiaveDocumento As String = CDate(r("Data").ToString).ToString("ddMMyyHHmmss") & "_" & r("NumeroDocumento").ToString
                 If Not collNumeroDocumento.Contains(chiaveDocumento) Then
                     ' The check above is required, because adding an existing key to a Collection
                     ' throws.
@@ -113,7 +113,7 @@ Partial Module mdlSyncPM
                         If r("Pagamento").ToString.ToUpper.Contains("TICKET") Then
                             dtr_pagamento = dt_modipagamento.Select("Descrizione LIKE '%TICKET%'")
                         Else
-                            dtr_pagamento = dt_modipagamento.Select("Descrizione='" & r("Pagamento").ToString.ToUpper & "'")
+                            dtr_pagamento = dt_modipagamento.Select("Descrizione='" & r("Pagamento").ToString.ToUpper.Replace("'", "''") & "'")
                         End If
 
                         If dtr_pagamento.Length > 0 Then tipoPagamento = CInt(dtr_pagamento(0)("Codice"))
@@ -142,9 +142,9 @@ Partial Module mdlSyncPM
 
                     mySqlDB.sqlSetField("Totale", ImportoTotale, clsSqlDB.sqlTipoDati.Numerico)
                     If idchiusuracasaPosMaster = 0 Then
-                        ' Without a closure number, year, month and day are joined unpadded. For
-                        ' example, 5 March 2024 gives 202435.
-                        mySqlDB.sqlSetField("ChiusuraCassa", CDate(r("Data")).Year & CDate(r("Data")).Month & CDate(r("Data")).Day, clsSqlDB.sqlTipoDati.Numerico)
+                        ' Without a closure number, the date as yyyyMMdd. For example, 5 March
+                        ' 2024 gives 20240305.
+                        mySqlDB.sqlSetField("ChiusuraCassa", CDate(r("Data")).ToString("yyyyMMdd"), clsSqlDB.sqlTipoDati.Numerico)
                     Else
                         mySqlDB.sqlSetField("ChiusuraCassa", idchiusuracasaPosMaster, clsSqlDB.sqlTipoDati.Numerico)
                     End If
@@ -315,13 +315,15 @@ Partial Module mdlSyncPM
                             mySqlDB.sqlUpdate(False)
                         End If
 
+                        ' The voucher part is the line sum less the document amount, both signed as
+                        ' stored, so a cancelled document gives a negative voucher part.
                         If ImportoDocumento > 0 And ImportoBP > 0 Then
                             mySqlDB = New clsSqlDB
                             mySqlDB.sqlConnection = connRemoteDB
                             mySqlDB.sqlTable = "Documenti_Pagamenti"
                             mySqlDB.sqlSetField("id_doc", idDoc, clsSqlDB.sqlTipoDati.Numerico)
                             mySqlDB.sqlSetField("CodicePagamento", tipoPagamento, clsSqlDB.sqlTipoDati.Testo)
-                            mySqlDB.sqlSetField("Importo", ImportoTotleRiga - Math.Abs(ImportoDocumento), clsSqlDB.sqlTipoDati.Numerico)
+                            mySqlDB.sqlSetField("Importo", ImportoTotleRiga - ImportoTotale, clsSqlDB.sqlTipoDati.Numerico)
                             mySqlDB.sqlSetField("Ticket", 1, clsSqlDB.sqlTipoDati.Numerico)
                             mySqlDB.sqlSetField("TicketQnt", 1, clsSqlDB.sqlTipoDati.Numerico)
                             mySqlDB.sqlInsert(False)
@@ -340,7 +342,7 @@ Partial Module mdlSyncPM
                             mySqlDB.sqlTable = "Documenti_Pagamenti"
                             mySqlDB.sqlSetField("id_doc", idDoc, clsSqlDB.sqlTipoDati.Numerico)
                             mySqlDB.sqlSetField("CodicePagamento", tipoPagamento, clsSqlDB.sqlTipoDati.Testo)
-                            mySqlDB.sqlSetField("Importo", ImportoTotleRiga - Math.Abs(ImportoDocumento), clsSqlDB.sqlTipoDati.Numerico)
+                            mySqlDB.sqlSetField("Importo", ImportoTotleRiga - ImportoTotale, clsSqlDB.sqlTipoDati.Numerico)
                             mySqlDB.sqlInsert(False)
 
                         Else

@@ -173,9 +173,8 @@ Partial Module mdlSyncPM
                 mySql.sqlSetField("CodiceOperazione", "LOG-STO", clsSqlDB.sqlTipoDati.Testo)
                 mySql.sqlSetField("RifDocumento", "STORNO (" & oTestata("Postazione").ToString.ToUpper & ")", clsSqlDB.sqlTipoDati.Testo)
             End If
-            ' Here the date text comes from ToString, so its format follows the machine's culture
-            ' settings rather than the fixed pattern used in SaveLogDocumenti.
-            mySql.sqlSetField("Data", oTestata("Data").ToString, clsSqlDB.sqlTipoDati.Testo)
+            ' The same fixed pattern as in SaveLogDocumenti, whatever the machine's culture.
+            mySql.sqlSetField("Data", CDate(oTestata("Data")).ToString("dd/MM/yyyy HH:mm:ss"), clsSqlDB.sqlTipoDati.Testo)
             mySql.sqlSetField("Tavolo", oTestata("Tavolo").ToString, clsSqlDB.sqlTipoDati.Numerico)
             mySql.sqlSetField("Voce", oTestata("DescrizioneN").ToString.ToUpper, clsSqlDB.sqlTipoDati.Testo)
             mySql.sqlSetField("Importo", oTestata("ImportoPerCassa").ToString, clsSqlDB.sqlTipoDati.Numerico)
@@ -190,7 +189,7 @@ Partial Module mdlSyncPM
             mySql.sqlSetField("QuantitaDopo", "0", clsSqlDB.sqlTipoDati.Numerico)
             mySql.sqlSetField("ValorePrima", oTestata("ImportoPerCassa").ToString, clsSqlDB.sqlTipoDati.Numerico)
             mySql.sqlSetField("ValoreDopo", 0, clsSqlDB.sqlTipoDati.Numerico)
-            mySql.sqlSetField("RifData", oTestata("Data").ToString, clsSqlDB.sqlTipoDati.Testo)
+            mySql.sqlSetField("RifData", CDate(oTestata("Data")).ToString("dd/MM/yyyy HH:mm:ss"), clsSqlDB.sqlTipoDati.Testo)
             mySql.sqlSetField("Note", oTestata("Motivo").ToString.ToUpper, clsSqlDB.sqlTipoDati.Testo)
             mySql.sqlSetField("postazione", oTestata("postazione").ToString, clsSqlDB.sqlTipoDati.Testo)
 
@@ -216,6 +215,7 @@ Partial Module mdlSyncPM
         If odt.Rows.Count > 0 Then myForm.eventSetLog(Now & " - Fine Importazione Tabella " & sTable)
 
         odt.Dispose()
+        ImportPosLogCancellazioni = True
 
     End Function
 

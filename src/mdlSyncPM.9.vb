@@ -22,7 +22,7 @@ Partial Module mdlSyncPM
         Dim myDB As New clsSqlDB()
         Dim id_mov_art As Long = 0
         Dim nQuantitaDB As Decimal = 0
-        Dim bolArticoloSingolo As Boolean = True
+        Dim bolArticoloSingolo As Boolean = False
         Dim dtElencoDistinte As New DataTable
 
         If id_art_principale = 0 Then Return 0
@@ -51,9 +51,12 @@ Partial Module mdlSyncPM
             For Each iRowTrovato As DataRow In dtDistinta.Rows
                 bolArticoloSingolo = True
 
-                ' Only positive linked ids are looked up for a nested list of parts.
+                ' Only positive linked ids are looked up for a nested list of parts; any other id has
+                ' none, whatever the row before had.
                 If iRowTrovato.Item("id_art") > 0 Then
                     dtElencoDistinte = getDistintaBaseTable(iRowTrovato.Item("id_art"))
+                Else
+                    dtElencoDistinte = New DataTable
                 End If
 
 

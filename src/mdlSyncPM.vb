@@ -224,6 +224,8 @@ Partial Module mdlSyncPM
 
         cmd.CommandText = "SELECT max(ChiusuraCassa) AS nChiusura FROM Documenti"
         myReader = cmd.ExecuteReader
+        ' A failed query leaves no reader: 0 lets the caller keep its date-based closure number.
+        If myReader Is Nothing Then Return 0
         myReader.Read()
 
         If (myReader("nChiusura") Is DBNull.Value = True) Then
@@ -317,7 +319,7 @@ Partial Module mdlSyncPM
 
                 For Each rep As DataRow In dtReparti.Rows
                     Dim iIDRepartoSub As Long = Val(rep("IDReparto").ToString)
-                    If (r("descrizione").ToString <> String.Empty) Then
+                    If (rep("descrizione").ToString <> String.Empty) Then
 
                         mySq = New clsSqlDB
                         mySq.sqlConnection = connRemoteDB
@@ -406,6 +408,7 @@ Partial Module mdlSyncPM
         Dim dtSource As DataTable = getAccessDataTable(oConn, "SELECT * FROM Varianti WHERE DescrizioneB<>''")
         Dim dtSourceRepVar As DataTable = getAccessDataTable(oConn, "SELECT * FROM RepartiVarianti WHERE IDReparto>0")
         Dim dtDestination As DataTable = getDataTable("SELECT * FROM STAMPANTI")
+        Dim dtExportSql As DataTable = getDataTable("SELECT * FROM Categorie_Varianti")
 
         For Each r As DataRow In dtSource.Rows
 
@@ -459,11 +462,11 @@ Partial Module mdlSyncPM
             End If
 
 
-            If (bolReImport = False) Then
+            ' In update mode the variant is matched on GuidCloud, which holds the source variant
+            ' code; a variant not yet in the remote table is inserted.
+            If (bolReImport = False) OrElse dtExportSql.Select("GuidCloud='" & r("Codice").ToString & "'").Length = 0 Then
                 mySq.sqlInsert(False)
             Else
-                ' In update mode the variant is matched on GuidCloud, which holds the source
-                ' variant code.
                 mySq.sqlSetWhere("GuidCloud", r("Codice").ToString, clsSqlDB.sqlTipoDati.Testo)
                 mySq.sqlUpdate
             End If
@@ -480,6 +483,7 @@ Partial Module mdlSyncPM
         dtSource.Dispose()
         dtSourceRepVar.Dispose()
         dtDestination.Dispose()
+        dtExportSql.Dispose()
 
     End Function
 

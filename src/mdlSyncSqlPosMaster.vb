@@ -348,6 +348,7 @@ Module mdlSyncSqlPosMaster
         Dim table_art As DataTable = getDataTable("SELECT * FROM Articoli")
         Dim table_cat As DataTable = getDataTable("SELECT * FROM CATEGORIE")
         Dim table_stampanti As DataTable = getDataTable("SELECT * FROM STAMPANTI")
+        Dim table_barcode As DataTable = getDataTable("SELECT * FROM Articoli_Barcode")
         Dim table_bar As DataTable = getAccessDataTable(oConn, "SELECT * FROM Barcode")
 
         ' Only articles with a department and a non-empty name are read. The join supplies the
@@ -403,10 +404,12 @@ Module mdlSyncSqlPosMaster
                 oSql.sqlSetField("id_sca", rowsx(0)("id_sys").ToString, clsSqlDB.sqlTipoDati.Numerico)
                 oSql.sqlSetField("categoria", rowsx(0)("Descrizione").ToString, clsSqlDB.sqlTipoDati.Testo)
             Else
-                ' Unmatched departments go under a VARIE category created once per call. The
-                ' category list is reloaded after each creation so later Selects see the new rows.
+                ' Unmatched departments go under a VARIE category, looked up and created only when
+                ' missing, once per call. The category list is reloaded after each creation so
+                ' later Selects see the new rows.
                 If nCategoriaVarie = 0 Then
-                    nCategoriaVarie = AddCategoryNew("VARIE")
+                    nCategoriaVarie = getCategoriaFromName("VARIE", True)
+                    If nCategoriaVarie = 0 Then nCategoriaVarie = AddCategoryNew("VARIE")
                     table_cat = getDataTable("SELECT * FROM CATEGORIE")
                 End If
 
@@ -414,7 +417,7 @@ Module mdlSyncSqlPosMaster
                 ' yet.
                 Dim nCat As Long = getCategoriaFromName(ROW("reparto").ToString)
                 If nCat = 0 Then
-                    AddCategoryNew(ROW("reparto").ToString, nCategoriaVarie)
+                    nCat = AddCategoryNew(ROW("reparto").ToString, nCategoriaVarie)
                     table_cat = getDataTable("SELECT * FROM CATEGORIE")
                 End If
                 oSql.sqlSetField("id_cat", nCategoriaVarie, clsSqlDB.sqlTipoDati.Numerico)
@@ -468,8 +471,8 @@ Module mdlSyncSqlPosMaster
             oSql.sqlSetField("CodiceFornitore", ROW("StringaFornitore").ToString, clsSqlDB.sqlTipoDati.Testo)
             oSql.sqlSetField("ControllaPrezzoZero", False, clsSqlDB.sqlTipoDati.Booleano)
             oSql.sqlSetField("TipoScadenza", 0, clsSqlDB.sqlTipoDati.Numerico)
-            ' A new GuidArticolo is generated on every import, updates included.
-            oSql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
+            ' GuidArticolo is given once, when the article is first written; updates keep it.
+            If table_art.Select("GuidCloud='" & ROW("Codice").ToString.Replace("'", "''") & "'").Length = 0 Then oSql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
             ' Articles without custom colours take their department's colours from the join.
             If ROW("ColorePersonalizzato").ToString() = 1 Then
                 oSql.sqlSetField("CellBackColor", ROW("BackColor").ToString, clsSqlDB.sqlTipoDati.Numerico)
@@ -492,8 +495,10 @@ Module mdlSyncSqlPosMaster
                 End If
             End If
 
-            ' idArt links the extra barcodes to the article written just above.
-            Dim idArt As Long = oSql.sqlID
+            ' idArt links the extra barcodes to the article written just above; an updated
+            ' article keeps its remote id_sys.
+            Dim oRowArt() As DataRow = table_art.Select("GuidCloud='" & ROW("Codice").ToString.Replace("'", "''") & "'")
+            Dim idArt As Long = If(oRowArt.Length > 0, CLng(oRowArt(0)("id_sys")), oSql.sqlID)
 
             If oSql.sqlErrorNumber <> 0 Then
                 myForm.eventSetLog(Now() & " - Errore " & oSql.sqlErrorDescription)
@@ -501,7 +506,7 @@ Module mdlSyncSqlPosMaster
 
             Dim ii As Integer = 0
             ' The loop starts at 1 because index 0 was already stored in the article's barcode
-            ' field.
+            ' field. A barcode already in the remote table is skipped.
             For ii = 1 To rows.Length - 1
                 Dim oSqlx As New clsSqlDB
                 oSqlx.sqlConnection = connRemoteDB
@@ -509,7 +514,7 @@ Module mdlSyncSqlPosMaster
                 oSqlx.sqlSetField("id_art", idArt, clsSqlDB.sqlTipoDati.Numerico)
                 oSqlx.sqlSetField("barcode", rows(ii)("barcode").ToString.ToUpper, clsSqlDB.sqlTipoDati.Testo)
                 oSqlx.sqlSetField("quantita", rows(ii)("quantita").ToString.ToUpper, clsSqlDB.sqlTipoDati.Numerico)
-                oSqlx.sqlInsert()
+                If table_barcode.Select("barcode='" & rows(ii)("barcode").ToString.ToUpper.Replace("'", "''") & "'").Length = 0 Then oSqlx.sqlInsert()
             Next
             myForm.eventSetIcon(2)
         Next
@@ -519,6 +524,7 @@ Module mdlSyncSqlPosMaster
         table_cat.Dispose()
         table_stampanti.Dispose()
         table_art.Dispose()
+        table_barcode.Dispose()
     End Function
 
     Private Function ImportSQLPosMasterUtenti(ByRef oConn As OleDbConnection, Optional bolReImport As Boolean = False) As Boolean
@@ -555,6 +561,8 @@ Module mdlSyncSqlPosMaster
         oSql.sqlSetField("GestionePresenza", 0, clsSqlDB.sqlTipoDati.Numerico)
         oSql.sqlSetField("Telefono", "+39 0000 000000", clsSqlDB.sqlTipoDati.Testo)
         oSql.sqlSetField("Email", "info@assistenza.example", clsSqlDB.sqlTipoDati.Testo)
+        ' The support account is written once, before the operators.
+        If table_cat_art.Select("id_sys=999").Length = 0 Then oSql.sqlInsert(True)
         For Each ROW As DataRow In table.Rows
             nCount += 1
             myForm.eventSetLog("Import " & sDESC & ": " & nCount & "/" & table.Rows.Count)
@@ -725,9 +733,9 @@ Module mdlSyncSqlPosMaster
 
             Dim sRiga As String = ROW(0).ToString.ToUpper
 
-            ' Keys are found by substring on the uppercased line. Only the first line containing
+            ' Keys are found by substring on the uppercased line. Only the first line starting with
             ' LOCALE; sets the business name.
-            If sRiga.Contains("LOCALE;") = True And sRagione = String.Empty Then
+            If sRiga.StartsWith("LOCALE;") = True And sRagione = String.Empty Then
                 sRagione = Replace(sRiga, "LOCALE;", "", 1, , CompareMethod.Binary)
 
                 If sRagione.Trim = String.Empty Then sRagione = "XXXXXXXXXX"
@@ -1229,7 +1237,7 @@ Module mdlSyncSqlPosMaster
             ' A head is identified by its timestamp (the hh field is the 12-hour clock) plus its
             ' document number. A second head with the same key is skipped in this run, and its
             ' Trasferito flag is not set.
-            Dim nKey As String = CDate(ROW("Data").ToString).ToString("ddMMyyhhmmss") & "_" & ROW("NumeroDocumento").ToString
+            Dim nKey As String = CDate(ROW("Data").ToString).ToString("ddMMyyHHmmss") & "_" & ROW("NumeroDocumento").ToString
 
             If colChiusure.Contains(nKey) = False Then
                 colChiusure.Add(nKey, nKey)
@@ -1273,10 +1281,9 @@ Module mdlSyncSqlPosMaster
 
                 oSql.sqlSetField("Totale", nTotDoc, clsSqlDB.sqlTipoDati.Numerico)
                 If nChiusuraCassa = 0 Then
-                    ' Without a restart, the closure number is year, month and day joined as text
-                    ' with no zero padding. Year Y, month 3, day 5 gives Y followed by 35. Month 1
-                    ' day 12 and month 11 day 2 give the same value.
-                    oSql.sqlSetField("ChiusuraCassa", CDate(ROW("Data")).Year & CDate(ROW("Data")).Month & CDate(ROW("Data")).Day, clsSqlDB.sqlTipoDati.Numerico)
+                    ' Without a restart, the closure number is the date as yyyyMMdd. Year Y,
+                    ' month 3, day 5 gives Y followed by 0305.
+                    oSql.sqlSetField("ChiusuraCassa", CDate(ROW("Data")).ToString("yyyyMMdd"), clsSqlDB.sqlTipoDati.Numerico)
                 Else
                     oSql.sqlSetField("ChiusuraCassa", nChiusuraCassa, clsSqlDB.sqlTipoDati.Numerico)
                 End If

@@ -24,6 +24,8 @@ Public Class ConfigTests
         Dim a As New Answerer(Answerer.OnForm(Of frmMSQLConfig)(Sub(f)
                                                                     loaded = f.txtFileTraining.Text & "|" & f.txtPathApp.Text & "|" & f.txtOrarioInvio.Text & "|" & f.chkMercoledi.Checked & f.chkMartedi.Checked
                                                                     f.txtKeyPos.Text = "POS2"
+                                                                    f.cmbInviaReport.SelectedIndex = 0
+                                                                    f.cmbInviaReport.SelectedIndex = 1
                                                                     Answerer.Click(f.btnsalva)
                                                                 End Sub), Answerer.Box("OK"))
         Using f As New frmMSQLConfig
@@ -38,6 +40,8 @@ Public Class ConfigTests
         Assert.True(Settings.InviaReport)
         Assert.Equal(2, Settings.TipologiaReport)
         Assert.Equal("PosBy", Settings.PosBySQLDB)
+        ' The saved remote server outlives the version presets and the report combos.
+        Assert.Equal(SqlServer & "|syncuser|test", Settings.MSQLRemoteServer & "|" & Settings.MSQLRemoteUser & "|" & Settings.MSQLRemotePassword)
     End Sub
 
     <Fact>

@@ -33,6 +33,19 @@ Public Class RemoteTests
     End Sub
 
     <Fact>
+    Public Sub SqlDB_OneObjectInsertsRowAfterRow()
+        Configure("POSMASTER", "/tmp/till")
+        ClearRemote()
+        OpenRemoteConnection()
+        Dim db As New clsSqlDB With {.sqlConnection = connRemoteDB, .sqlTable = "Stampanti"}
+        For Each reparto As String In {"BAR", "CUCINA"}
+            db.sqlSetField("reparto", reparto)
+            Assert.True(db.sqlInsert())
+            Assert.Equal(reparto, Remote("SELECT reparto FROM Stampanti WHERE id_sys=" & db.sqlID).Rows(0)(0))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub EmptyDB_AsksThenEmptiesTheRemoteTables()
         Configure("POSMASTER", "/tmp/till")
         Remote("INSERT INTO Articoli (Articolo) VALUES ('PIZZA'); INSERT INTO Documenti (numero) VALUES (1); INSERT INTO Causali (Tipo) VALUES ('LIS-VEN'); INSERT INTO Causali (Tipo) VALUES ('ALTRO')")

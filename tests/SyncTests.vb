@@ -26,6 +26,7 @@ Public Class SyncTests
         Assert.Equal("SALA,ASPORTO", String.Join(",", Remote("SELECT nome FROM Sale ORDER BY codice").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
         Assert.Equal("ASPORTO", Value("SELECT s.nome FROM Tavoli t, Sale s WHERE t.id_sal=s.id_sys AND t.id_sys=50"))
         Assert.Equal("AUT1;AUT3;", Value("SELECT Moduli FROM Utenti WHERE utente='MARIO'"))
+        Assert.Equal("ADMIN", Value("SELECT utente FROM Utenti WHERE id_sys=999"))
         Assert.Equal("[10]; ", Value("SELECT Ids_Cat FROM Categorie_Varianti"))
         ' Margherita: department 10 (ordinal 3), article ordinal 5; Tiramisu's department is in no group.
         Dim pizza As DataRow = Remote("SELECT a.posizione, a.Listino1, c.descrizione FROM Articoli a, Categorie c WHERE a.id_sca=c.id_sys AND a.GuidCloud='500'").Rows(0)
@@ -57,8 +58,13 @@ Public Class SyncTests
             Remote("UPDATE Categorie_Varianti SET Prezzo=2, GuidUpdate='' WHERE GuidCloud='100'")
             Stubs.Till(db, "INSERT INTO DocumentiTesta (IDChiusura, Trasferito, Data, NumeroDocumento, TipoDocumento, Pagamento, ImportoDocumento, Coperti, IDCliente, Tavolo, IDOperatoreChiusura, postazioneDOC) VALUES (3, 0, '2026-12-15 21:00:00', 3, 1, 'CARTA', 4, 1, 0, 1, 1, 'CASSA1'); " &
                        "INSERT INTO DocumentiCorpo VALUES (3, 4, 1, 502, 12, 'Tiramisu', 'Tiramisu', 1, 4, 4, 4, 10, 1, '2026-12-15 21:00:00', 0, 0)")
+            ' Two receipts whose dates, joined unpadded, would give the same closure number.
+            Stubs.Till(db, "INSERT INTO DocumentiTesta (IDChiusura, Trasferito, Data, NumeroDocumento, TipoDocumento, Pagamento, ImportoDocumento, Coperti, IDCliente, Tavolo, IDOperatoreChiusura) VALUES (5, 0, '2026-01-12 12:00:00', 5, 1, 'CARTA', 0, 1, 0, 1, 1); " &
+                       "INSERT INTO DocumentiTesta (IDChiusura, Trasferito, Data, NumeroDocumento, TipoDocumento, Pagamento, ImportoDocumento, Coperti, IDCliente, Tavolo, IDOperatoreChiusura) VALUES (6, 0, '2026-11-02 12:00:00', 6, 1, 'CARTA', 0, 1, 0, 1, 1)")
             Assert.True(SyncPass(f))
-            ' A restart runs the first-pass imports again, now as updates.
+            ' A restart runs the first-pass imports again, now as updates, and takes what the till
+            ' gained since: a variant, an output and a price list.
+            Stubs.Till(db, "INSERT INTO Varianti VALUES (101, 'Basilico', 'Basilico', 0.5, 0, 0, 0, 0, 0, 1, 0, 1, 0); INSERT INTO Uscite VALUES (3, 'Forno'); INSERT INTO Listini VALUES (3, 'Delivery')")
             m_FirstOpen = True
             Assert.True(SyncPass(f))
         End Using
@@ -66,11 +72,17 @@ Public Class SyncTests
         Assert.Equal("9999", Stubs.Till(db, "SELECT Pwd FROM Operatori WHERE CodiceOperatore=1").Rows(0)(0))
         Assert.Equal(2D, Stubs.Till(db, "SELECT PrezzoPiu FROM Varianti WHERE Codice=100").Rows(0)(0))
         Assert.Equal(0, Remote("SELECT * FROM Articoli WHERE GuidUpdate=''").Rows.Count)
-        Assert.Equal(3, Remote("SELECT * FROM Documenti").Rows.Count)
+        Assert.Equal(5, Remote("SELECT * FROM Documenti").Rows.Count)
+        Assert.Equal("20260112,20261102", String.Join(",", Remote("SELECT ChiusuraCassa FROM Documenti WHERE numero>4 ORDER BY numero").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
         Assert.Equal(3, Remote("SELECT * FROM Articoli").Rows.Count)
+        Assert.Equal(1, Remote("SELECT * FROM Articoli_Barcode").Rows.Count)
         Assert.Equal(5, Remote("SELECT * FROM Categorie").Rows.Count)
         Assert.Equal(2, Remote("SELECT * FROM Sale").Rows.Count)
+        Assert.Equal(4, Remote("SELECT * FROM Tavoli").Rows.Count)
         Assert.Equal(1, Remote("SELECT * FROM Clienti").Rows.Count)
+        Assert.Equal("MOZZARELLA,BASILICO", String.Join(",", Remote("SELECT Descrizione FROM Categorie_Varianti ORDER BY GuidCloud").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+        Assert.Equal(3, Remote("SELECT * FROM Stampanti").Rows.Count)
+        Assert.Equal(3, Remote("SELECT * FROM Causali WHERE Tipo='LIS-VEN'").Rows.Count)
     End Sub
 
     <Fact>

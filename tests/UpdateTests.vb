@@ -30,7 +30,7 @@ Public Class UpdateTests
         ClearRemote()
         ClearRemote("ZenlenorLiveOperatori")
         Remote("INSERT INTO Utenti (GuidCloud, Utente, Password, Moduli, DocumentiSospesi, SpostaParziale, Fattorino, PerTerminale, ChiusureTerminale, ScontiTerminale, StorniTerminale, PrezziTerminale) " &
-               "VALUES ('1', 'Luigi', '4321', 'AUT2;', 0, 1, 0, 0, 0, 0, 0, 0)", "ZenlenorLiveOperatori")
+               "VALUES ('1', 'Luigi', '4321', 'AUT2;NOAUT1;', 0, 1, 0, 0, 0, 0, 0, 0)", "ZenlenorLiveOperatori")
         Dim till As String = MakeTill()
         FillTill(till)
         Configure("POSMASTER", till)

@@ -268,6 +268,30 @@ Namespace My
                 Me("SmtpServer") = value
             End Set
         End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("YOUR_SMTP_PASSWORD")>
+        Public Property SmtpPassword() As String
+            Get
+                Return CType(Me("SmtpPassword"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("SmtpPassword") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("")>
+        Public Property AppPassword() As String
+            Get
+                Return CType(Me("AppPassword"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("AppPassword") = value
+            End Set
+        End Property
     End Class
 End Namespace
 

@@ -1,6 +1,6 @@
 ' Part of the SQL Server stand-in (see Program.vb): the thin T-SQL shim. It rewrites only what the
 ' project's SQL needs ([names], [dbo]., TOP n, T-SQL types and IDENTITY in DDL, SET IDENTITY_INSERT,
-' parameters) and lets PostgreSQL do the work; Prepare gives each database a datetime domain, a +
+' parameters, @@IDENTITY: the id_sys of the session's last insert) and lets PostgreSQL do the work; Prepare gives each database a datetime domain, a +
 ' operator for text, YEAR and FORMAT, and case-insensitive text (citext) as SQL Server's collation.
 Imports System.Collections.Concurrent
 Imports System.Globalization
@@ -12,6 +12,7 @@ Class Statement
     Public OriginalText As String
     Public NoOp As Boolean
     Public IdentityOffTable As String
+    Public Insert As Boolean
     Public DdlNames As New List(Of String)
 End Class
 
@@ -105,13 +106,29 @@ Module Shim
             Return -1
         End If
         Dim result As Long
+        Dim identity As Object = Nothing
         Using cmd As New NpgsqlCommand(st.Sql, conn)
             Using r = cmd.ExecuteReader()
-                If r.FieldCount > 0 Then onResult(r)
+                If st.Insert Then
+                    ' The inserted rows come back through RETURNING *; only their id_sys is kept.
+                    While r.Read()
+                        For c As Integer = 0 To r.FieldCount - 1
+                            If r.GetName(c).Equals("id_sys", StringComparison.OrdinalIgnoreCase) Then identity = r.GetValue(c)
+                        Next
+                    End While
+                ElseIf r.FieldCount > 0 Then
+                    onResult(r)
+                End If
                 r.Close()
                 result = r.RecordsAffected
             End Using
         End Using
+        If identity IsNot Nothing Then
+            Using cmd As New NpgsqlCommand("SELECT set_config('tds.identity', @v, false)", conn)
+                cmd.Parameters.AddWithValue("v", Convert.ToString(identity, CultureInfo.InvariantCulture))
+                cmd.ExecuteNonQuery()
+            End Using
+        End If
         If st.DdlNames.Count > 0 Then
             Dim map As ConcurrentDictionary(Of String, String) = Names.GetOrAdd(conn.Database, Function(k) New ConcurrentDictionary(Of String, String))
             For Each n As String In st.DdlNames
@@ -287,6 +304,7 @@ Module Shim
                     text = Quote(t.Text)
                 Case TokKind.Param
                     If params IsNot Nothing AndAlso params.ContainsKey(t.Text) Then text = Literal(params(t.Text))
+                    If t.Text.Equals("@@IDENTITY", StringComparison.OrdinalIgnoreCase) Then text = "nullif(current_setting('tds.identity', true), '')::numeric"
                 Case TokKind.Other
                 Case TokKind.Word
                     If t.Bracketed AndAlso t.Text.Equals("dbo", StringComparison.OrdinalIgnoreCase) AndAlso nxt IsNot Nothing AndAlso nxt.Text = "." Then
@@ -326,6 +344,8 @@ Module Shim
             i += 1
         End While
         If limit IsNot Nothing Then out.Append(" LIMIT ").Append(limit)
+        st.Insert = IsWord(first, "INSERT")
+        If st.Insert Then out.Append(" RETURNING *")
         st.Sql = out.ToString()
         Return st
     End Function
