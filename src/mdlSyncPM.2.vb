@@ -197,7 +197,8 @@ Partial Module mdlSyncPM
             'TipoScadenza
             mySql.sqlSetField("TipoScadenza", 0, clsSqlDB.sqlTipoDati.Numerico)
             'GuidArticolo, given once when the article is first written and kept by later updates
-            If dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'").Length = 0 Then mySql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
+            Dim dRart() As DataRow = dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'")
+            If dRart.Length = 0 Then mySql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
             ' Value 1 keeps the article's own colours. Any other value uses the department colours
             ' taken from the join aliases.
             If dR.Item("ColorePersonalizzato").ToString = 1 Then
@@ -213,7 +214,7 @@ Partial Module mdlSyncPM
             Else
                 ' Matching on reimport uses GuidCloud, which holds the Access Codice set above, so
                 ' that field must keep its value between runs.
-                Dim dRarticoli() As DataRow = dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'")
+                Dim dRarticoli() As DataRow = dRart
                 If dRarticoli.Length = 0 Then
                     ' PrezzoA is set to 0 only for articles newly inserted during reimport.
                     ' Updates leave the stored value untouched.
@@ -228,7 +229,6 @@ Partial Module mdlSyncPM
 
             ' Read before the error check, so extra barcodes are written even when the insert or
             ' update reported an error. An updated article keeps its remote id_sys.
-            Dim dRart() As DataRow = dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'")
             Dim idArt As Long = If(dRart.Length > 0, CLng(dRart(0).Item("id_sys")), mySql.sqlID)
 
             If mySql.sqlErrorNumber <> 0 Then

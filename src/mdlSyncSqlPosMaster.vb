@@ -472,7 +472,8 @@ Module mdlSyncSqlPosMaster
             oSql.sqlSetField("ControllaPrezzoZero", False, clsSqlDB.sqlTipoDati.Booleano)
             oSql.sqlSetField("TipoScadenza", 0, clsSqlDB.sqlTipoDati.Numerico)
             ' GuidArticolo is given once, when the article is first written; updates keep it.
-            If table_art.Select("GuidCloud='" & ROW("Codice").ToString.Replace("'", "''") & "'").Length = 0 Then oSql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
+            Dim oRowArt() As DataRow = table_art.Select("GuidCloud='" & ROW("Codice").ToString.Replace("'", "''") & "'")
+            If oRowArt.Length = 0 Then oSql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
             ' Articles without custom colours take their department's colours from the join.
             If ROW("ColorePersonalizzato").ToString() = 1 Then
                 oSql.sqlSetField("CellBackColor", ROW("BackColor").ToString, clsSqlDB.sqlTipoDati.Numerico)
@@ -497,7 +498,6 @@ Module mdlSyncSqlPosMaster
 
             ' idArt links the extra barcodes to the article written just above; an updated
             ' article keeps its remote id_sys.
-            Dim oRowArt() As DataRow = table_art.Select("GuidCloud='" & ROW("Codice").ToString.Replace("'", "''") & "'")
             Dim idArt As Long = If(oRowArt.Length > 0, CLng(oRowArt(0)("id_sys")), oSql.sqlID)
 
             If oSql.sqlErrorNumber <> 0 Then
