@@ -275,8 +275,8 @@ Public Class frmSync
 
             If OpenConnectionPosMaster(m_ImportType.ToUpper) = False Then
                 bOkLocal = False
-                eventSetIcon(4)
                 eventSetLog("Errore comunicazione database PosMaster!")
+                eventSetIcon(4)
             Else
                 If OpenRemoteConnection(False) = False Then
                     bOkRemoto = False
