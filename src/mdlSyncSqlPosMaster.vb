@@ -486,7 +486,7 @@ Module mdlSyncSqlPosMaster
             If bolReImport = False Then
                 oSql.sqlInsert()
             Else
-                Dim oRow() As DataRow = table_art.Select("GuidCloud='" & ROW("Codice").ToString & "'")
+                Dim oRow() As DataRow = oRowArt
 
                 If oRow.Length = 0 Then
                     oSql.sqlInsert()

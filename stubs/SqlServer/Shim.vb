@@ -1,7 +1,8 @@
 ' Part of the SQL Server stand-in (see Program.vb): the thin T-SQL shim. It rewrites only what the
 ' project's SQL needs ([names], [dbo]., TOP n, T-SQL types and IDENTITY in DDL, SET IDENTITY_INSERT,
-' parameters, @@IDENTITY: the id_sys of the session's last insert) and lets PostgreSQL do the work; Prepare gives each database a datetime domain, a +
-' operator for text, YEAR and FORMAT, and case-insensitive text (citext) as SQL Server's collation.
+' parameters, @@IDENTITY: the id_sys of the session's last insert) and lets PostgreSQL do the work;
+' Prepare gives each database a datetime domain, a + operator for text, YEAR and FORMAT, and
+' case-insensitive text (citext) as SQL Server's collation.
 Imports System.Collections.Concurrent
 Imports System.Globalization
 Imports System.Text
