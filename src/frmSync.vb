@@ -18,8 +18,8 @@ Public Class frmSync
 
         ' Timer intervals are in milliseconds: 2 minutes before the first sync and 1 minute before
         ' the first report check.
-        tTimer.Interval = 120000
-        tTimerReport.Interval = 60000
+        tTimer.Interval = m_SyncTimerMilliseconds
+        tTimerReport.Interval = m_SyncTimerReportMilliseconds
 
         If MSQL_RemoteServer = String.Empty Or m_ImportType = String.Empty Then
             frmMSQLConfig.ShowDialog()
@@ -170,8 +170,7 @@ Public Class frmSync
             ' A failed connection keeps the stop icon until the next pass.
             If bOkRemoto = True And bOkLocal = True Then eventSetIcon(1)
 
-            ' Thread.Sleep takes milliseconds, so m_SyncTimerSecond is read as milliseconds.
-            Threading.Thread.Sleep(CInt(m_SyncTimerSecond))
+            Threading.Thread.Sleep(CInt(m_SyncTimerMilliseconds))
 
         Loop
 
@@ -319,7 +318,7 @@ Public Class frmSync
                 End If
             End If
 
-            Threading.Thread.Sleep(CInt(m_SyncTimerReportSecond))
+            Threading.Thread.Sleep(CInt(m_SyncTimerReportMilliseconds))
 
         Loop
 

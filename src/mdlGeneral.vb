@@ -31,8 +31,8 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
     ''' <summary>
     ''' Timer values are milliseconds: 120000 is 120 seconds, 60000 is 60 seconds.
     ''' </summary>
-    Public m_SyncTimerSecond As Long = 120000      'Syncronizzazione TIMER aspetta 120 sencondo ogni sincroniz
-    Public m_SyncTimerReportSecond As Long = 60000 'Syncronizzazione TIMER aspetta 60 sencondo ogni sincroniz
+    Public m_SyncTimerMilliseconds As Long = 120000      'Syncronizzazione TIMER aspetta 120 sencondo ogni sincroniz
+    Public m_SyncTimerReportMilliseconds As Long = 60000 'Syncronizzazione TIMER aspetta 60 sencondo ogni sincroniz
     Public m_SyncAll As Boolean = True
 
     Public m_StopSync As Boolean = False

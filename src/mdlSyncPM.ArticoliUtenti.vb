@@ -248,7 +248,7 @@ Partial Module mdlSyncPM
                 If dtRemoteBarcode.Select("barcode='" & dRS(I).Item("barcode").ToString.ToUpper.Replace("'", "''") & "'").Length = 0 Then mysqlB.sqlInsert(False)
             Next
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
 
         Next
 
@@ -422,7 +422,7 @@ Partial Module mdlSyncPM
                 myForm.eventSetLog(Now & " - Errore " & mySql.sqlErrorDescription)
             End If
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
 
         Next
 

@@ -191,7 +191,7 @@ Partial Module mdlSyncPM
             End If
 
             If db.sqlErrorNumber <> 0 Then myForm.eventSetLog(Now & " - Errore " & db.sqlErrorDescription)
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now & " - Fine Importazione Tabella " & strNomeTabella)
@@ -237,7 +237,7 @@ Partial Module mdlSyncPM
             End If
 
             If db.sqlErrorNumber <> 0 Then myForm.eventSetLog(Now & " - Errore " & db.sqlErrorDescription)
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
         myForm.eventSetLog(Now & " - Fine Importazione Tabella Listini")
 
@@ -471,7 +471,7 @@ Partial Module mdlSyncPM
                 ' room itself when it has no tables.
                 If db.sqlErrorNumber <> 0 Then myForm.eventSetLog(Now & " - Errore " & db.sqlErrorDescription)
             End If
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now & " - Fine Importazione Tabella " & strNomeTabella)

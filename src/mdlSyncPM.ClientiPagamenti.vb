@@ -75,7 +75,7 @@ Partial Module mdlSyncPM
 
             ' Errors are only logged, and the loop moves on to the next row.
             If objDb.sqlErrorNumber <> 0 Then myForm.eventSetLog(Now() & " - Errore " & objDb.sqlErrorDescription)
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sqlTable)
@@ -151,7 +151,7 @@ Partial Module mdlSyncPM
                 End If
 
                 If objDb.sqlErrorNumber <> 0 Then myForm.eventSetLog(Now() & " - Errore " & objDb.sqlErrorDescription)
-                myForm.eventSetIcon(2)
+                myForm.eventSetIcon(iconaSync.Lavorazione)
             End If
         Next
 

@@ -489,7 +489,7 @@ Partial Module mdlSyncPM
                 End If
                 ' Updated for every document newer than the watermark, including the duplicates
                 ' skipped by key.
-                myForm.eventSetIcon(2)
+                myForm.eventSetIcon(iconaSync.Lavorazione)
             End If
         Next
 

@@ -383,7 +383,7 @@ Partial Module mdlSyncPM
                     End If
                 End If
                 ' Updated for every header row, including skipped duplicates.
-                myForm.eventSetIcon(2)
+                myForm.eventSetIcon(iconaSync.Lavorazione)
             Next
 
             If dtr.Rows.Count > 0 Then myForm.eventSetLog(Now & " - Fine Importazione Tabella Documenti Ripristinati, Cancellati e Convertiti")

@@ -209,7 +209,7 @@ Partial Module mdlSyncPM
                 ExecuteAccessQuery("UPDATE Log SET Trasferito=1 WHERE ID=" & oTestata("ID").ToString, oConn, False)
             End If
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         If odt.Rows.Count > 0 Then myForm.eventSetLog(Now & " - Fine Importazione Tabella " & sTable)

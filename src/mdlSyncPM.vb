@@ -381,7 +381,7 @@ Partial Module mdlSyncPM
             End If
 
             'Aggiorna messaggio di connessione
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
 
         Next
 
@@ -477,7 +477,7 @@ Partial Module mdlSyncPM
         Next
 
         'Aggiorna messaggio di connessione
-        myForm.eventSetIcon(2)
+        myForm.eventSetIcon(iconaSync.Lavorazione)
         myForm.eventSetLog(Now & " - Fine Importazione Tabella " & dTableName)
 
         dtSource.Dispose()

@@ -243,7 +243,7 @@ Module mdlSyncSqlPosMaster
                     End If
                 Next
             End If
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sDESC)
@@ -326,7 +326,7 @@ Module mdlSyncSqlPosMaster
             End If
         Next
 
-        myForm.eventSetIcon(2)
+        myForm.eventSetIcon(iconaSync.Lavorazione)
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sDESC)
         table.Dispose()
         table_rep.Dispose()
@@ -516,7 +516,7 @@ Module mdlSyncSqlPosMaster
                 oSqlx.sqlSetField("quantita", rows(ii)("quantita").ToString.ToUpper, clsSqlDB.sqlTipoDati.Numerico)
                 If table_barcode.Select("barcode='" & rows(ii)("barcode").ToString.ToUpper.Replace("'", "''") & "'").Length = 0 Then oSqlx.sqlInsert()
             Next
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sDESC)
@@ -653,7 +653,7 @@ Module mdlSyncSqlPosMaster
 
             If oSql.sqlErrorNumber <> 0 Then myForm.eventSetLog(Now() & " - Errore " & oSql.sqlErrorDescription)
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sDESC)
@@ -863,7 +863,7 @@ Module mdlSyncSqlPosMaster
                 myForm.eventSetLog(Now() & " - Errore " & oSql.sqlErrorDescription)
             End If
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
 
         Next
 
@@ -910,7 +910,7 @@ Module mdlSyncSqlPosMaster
                 myForm.eventSetLog(Now() & " - Errore " & oSql.sqlErrorDescription)
             End If
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella Listini")
@@ -1114,7 +1114,7 @@ Module mdlSyncSqlPosMaster
                 End If
             End If
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sDESC)
@@ -1183,7 +1183,7 @@ Module mdlSyncSqlPosMaster
                 myForm.eventSetLog(Now() & " - Errore " & oSql.sqlErrorDescription)
             End If
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
 
         myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sDESC)
@@ -1510,7 +1510,7 @@ Module mdlSyncSqlPosMaster
                     ExecuteAccessQuery("UPDATE DocumentiTesta SET Trasferito=1 WHERE IDChiusura=" & ROW("IDChiusura").ToString, oConn)
                 End If
             End If
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
         If bolTraining = False Then
             If table_doct.Rows.Count > 0 Then myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sDESC)
@@ -1619,7 +1619,7 @@ Module mdlSyncSqlPosMaster
                 ExecuteAccessQuery("UPDATE Log SET Trasferito=1 WHERE ID=" & ROW("ID").ToString, oConn)
             End If
 
-            myForm.eventSetIcon(2)
+            myForm.eventSetIcon(iconaSync.Lavorazione)
         Next
         If table_log.Rows.Count > 0 Then myForm.eventSetLog(Now() & " - Fine Importazione Tabella " & sDESC)
         table_log.Dispose()

@@ -47,7 +47,7 @@ Public Class ReportTests
         Settings.EmailInvioReport = "titolare@example.org"
         Settings.GiorniInvioReport = (If(Weekday(Today) = 1, 7, Weekday(Today) - 1)).ToString() & ";"
         Settings.OrarioInvioReport = Now.ToString("HH:mm")
-        m_SyncTimerReportSecond = Integer.MaxValue
+        m_SyncTimerReportMilliseconds = Integer.MaxValue
         Dim before As Integer = If(Directory.Exists(MailDir), Directory.GetFiles(MailDir).Length, 0)
         Using f As New frmSync
             RunWorker(f, "sincInitReport", "Report inviato", "Errore")

@@ -89,7 +89,7 @@ Public Class SyncTests
     Public Sub UnreachableRemoteServer_IsLogged()
         NewTill()
         MSQL_RemoteServer = "127.0.0.1,1"
-        m_SyncTimerSecond = Integer.MaxValue
+        m_SyncTimerMilliseconds = Integer.MaxValue
         Using f As New frmSync
             RunWorker(f, "sincInitPosMaster", "Errore comunicazione database Remote SQL!")
             Assert.Equal("Errore comunicazione database Remote SQL!", f.dgLog.Rows(0).Cells(1).Value)
