@@ -24,7 +24,7 @@ Public Class frmMSQLConfig
 
     End Sub
 
-    Private Sub frmAppConfig_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMSQLConfig_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Any setting that fails to load is skipped, and the field keeps its previous value.
         On Error Resume Next
 
@@ -32,7 +32,7 @@ Public Class frmMSQLConfig
 
         ' Setting Text selects the matching item and raises cmbTipoSync_SelectedIndexChanged,
         ' which overwrites txtPathApp with a default. The saved path is therefore loaded after
-        ' this line, at 912.
+        ' this line.
         cmbTipoSync.Text = My.Settings.ImportType
 
         ' An empty or unknown saved type matches no item, so the first type is used.

@@ -4,7 +4,7 @@ Public Class frmSync
 
     Dim trdCloudApp As Thread
 
-    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmSync_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         If m_AppZenlenor Then
             lblTitolo.Text = "EldeLor Service"
@@ -176,17 +176,17 @@ Public Class frmSync
 
     End Sub
 
-    Public Sub eventSetLog(ByVal sender As String)
+    Public Sub eventSetLog(ByVal sLog As String)
 
         If myForm.InvokeRequired Then
-            myForm.Invoke(New SetLog(AddressOf Me.eventSetLog), sender)
+            myForm.Invoke(New SetLog(AddressOf Me.eventSetLog), sLog)
         Else
 
             If myForm.dgLog.RowCount > 1000 Then
                 myForm.dgLog.Rows.RemoveAt(dgLog.RowCount - 1)
             End If
 
-            myForm.dgLog.Rows.Insert(0, FormatDateTime(Now, DateFormat.LongTime), sender, picIconGreen.Image)
+            myForm.dgLog.Rows.Insert(0, FormatDateTime(Now, DateFormat.LongTime), sLog, picIconGreen.Image)
 
             myForm.dgLog.Rows(0).Selected = True
         End If
@@ -196,20 +196,20 @@ Public Class frmSync
 
     End Sub
 
-    Public Delegate Sub SetLog(ByVal sender As String)
+    Public Delegate Sub SetLog(ByVal sLog As String)
 
     Public Delegate Sub SetTextLog(ByVal sLog As String, ByVal bolError As Boolean)
 
-    Public Delegate Sub SetIcon(ByVal sender As Int32)
-    Public Sub eventSetIcon(ByVal sender As Int32)
+    Public Delegate Sub SetIcon(ByVal nIcona As Int32)
+    Public Sub eventSetIcon(ByVal nIcona As Int32)
         If myForm.InvokeRequired Then
-            myForm.Invoke(New SetIcon(AddressOf Me.eventSetIcon), sender)
+            myForm.Invoke(New SetIcon(AddressOf Me.eventSetIcon), nIcona)
         Else
             ' Codes 1 to 4 select the tray icon; any other value leaves it unchanged.
-            If sender = 1 Then myForm.niNetBar.Icon = My.Resources.icon_cloud_start
-            If sender = 2 Then myForm.niNetBar.Icon = My.Resources.icon_cloud_sincro
-            If sender = 3 Then myForm.niNetBar.Icon = My.Resources.icon_cloud_sincro_error
-            If sender = 4 Then myForm.niNetBar.Icon = My.Resources.icon_cloud_stop
+            If nIcona = 1 Then myForm.niNetBar.Icon = My.Resources.icon_cloud_start
+            If nIcona = 2 Then myForm.niNetBar.Icon = My.Resources.icon_cloud_sincro
+            If nIcona = 3 Then myForm.niNetBar.Icon = My.Resources.icon_cloud_sincro_error
+            If nIcona = 4 Then myForm.niNetBar.Icon = My.Resources.icon_cloud_stop
         End If
     End Sub
 

@@ -21,7 +21,7 @@ Partial Module mdlSyncPM
 
         ' Rows with stato 'X' are left out, so during reimport their code counts as absent and the
         ' article is inserted again as a new row.
-        Dim dtLocalArticoli As DataTable = getDataTable("SELECT * FROM Articoli WHERE stato <> 'X' ", "Table", False)
+        Dim dtRemoteArticoli As DataTable = getDataTable("SELECT * FROM Articoli WHERE stato <> 'X' ", "Table", False)
         Dim dtRemoteCategorie As DataTable = getDataTable("SELECT * FROM CATEGORIE", "Table", False)
         Dim dtRemotePrinters As DataTable = getDataTable("SELECT * FROM STAMPANTI", "Table", False)
 
@@ -197,7 +197,7 @@ Partial Module mdlSyncPM
             'TipoScadenza
             mySql.sqlSetField("TipoScadenza", 0, clsSqlDB.sqlTipoDati.Numerico)
             'GuidArticolo, given once when the article is first written and kept by later updates
-            Dim dRart() As DataRow = dtLocalArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'")
+            Dim dRart() As DataRow = dtRemoteArticoli.Select("GuidCloud='" & dR.Item("Codice").ToString.Replace("'", "''") & "'")
             If dRart.Length = 0 Then mySql.sqlSetField("GuidArticolo", Guid.NewGuid.ToString, clsSqlDB.sqlTipoDati.Testo)
             ' Value 1 keeps the article's own colours. Any other value uses the department colours
             ' taken from the join aliases.
@@ -214,8 +214,7 @@ Partial Module mdlSyncPM
             Else
                 ' Matching on reimport uses GuidCloud, which holds the Access Codice set above, so
                 ' that field must keep its value between runs.
-                Dim dRarticoli() As DataRow = dRart
-                If dRarticoli.Length = 0 Then
+                If dRart.Length = 0 Then
                     ' PrezzoA is set to 0 only for articles newly inserted during reimport.
                     ' Updates leave the stored value untouched.
                     mySql.sqlSetField("PrezzoA", 0, clsSqlDB.sqlTipoDati.Numerico)
@@ -257,7 +256,7 @@ Partial Module mdlSyncPM
         dtArticoli.Dispose()
         dtRemoteCategorie.Dispose()
         dtRemotePrinters.Dispose()
-        dtLocalArticoli.Dispose()
+        dtRemoteArticoli.Dispose()
         dtRemoteBarcode.Dispose()
 
     End Function
@@ -268,9 +267,8 @@ Partial Module mdlSyncPM
         Dim sTable As String = "Utenti"
         Dim idx As Integer = 0
 
-        ' Holds the Access Operatori rows that are imported below.
-        Dim dtArticoli As DataTable = getAccessDataTable(oConn, "SELECT * FROM Operatori", False)
-        Dim dtLocalUtenti As DataTable = getDataTable("SELECT * FROM Utenti", "Table", False)
+        Dim dtOperatori As DataTable = getAccessDataTable(oConn, "SELECT * FROM Operatori", False)
+        Dim dtRemoteUtenti As DataTable = getDataTable("SELECT * FROM Utenti", "Table", False)
 
 
         On Error Resume Next
@@ -306,12 +304,12 @@ Partial Module mdlSyncPM
         mySql.sqlSetField("Email", "info@supporto.example", clsSqlDB.sqlTipoDati.Testo)
 
         ' The support administrator is written once, before the operators.
-        If dtLocalUtenti.Select("id_sys=999").Length = 0 Then mySql.sqlInsert(True)
+        If dtRemoteUtenti.Select("id_sys=999").Length = 0 Then mySql.sqlInsert(True)
 
-        For Each dR As DataRow In dtArticoli.Rows
+        For Each dR As DataRow In dtOperatori.Rows
 
             idx += 1
-            myForm.eventSetLog("Import " & sTable & ": " & idx & "/" & dtArticoli.Rows.Count)
+            myForm.eventSetLog("Import " & sTable & ": " & idx & "/" & dtOperatori.Rows.Count)
 
             mySql = New clsSqlDB
             mySql.sqlConnection = connRemoteDB
@@ -403,11 +401,11 @@ Partial Module mdlSyncPM
                 mySql.sqlInsert(True)
             Else
 
-                ' A local user with the same id_sys is updated. Otherwise id_sys is set explicitly
+                ' A remote user with the same id_sys is updated. Otherwise id_sys is set explicitly
                 ' so the operator code is kept as the key.
-                Dim dRarticoli() As DataRow = dtLocalUtenti.Select("id_sys='" & dR.Item("CodiceOperatore").ToString & "'")
+                Dim dRutenti() As DataRow = dtRemoteUtenti.Select("id_sys='" & dR.Item("CodiceOperatore").ToString & "'")
 
-                If dRarticoli.Length = 0 Then
+                If dRutenti.Length = 0 Then
                     mySql.sqlSetField("id_sys", dR.Item("CodiceOperatore").ToString, clsSqlDB.sqlTipoDati.Numerico)
 
                     mySql.sqlInsert(True)
@@ -428,7 +426,7 @@ Partial Module mdlSyncPM
 
         myForm.eventSetLog(Now & " - Fine Importazione Tabella " & sTable)
 
-        dtArticoli.Dispose()
+        dtOperatori.Dispose()
 
     End Function
 

@@ -533,7 +533,7 @@ Module mdlSyncSqlPosMaster
         Dim nCount As Integer = 0
 
         Dim table As DataTable = getAccessDataTable(oConn, "SELECT * FROM Operatori WHERE Operatore<>''")
-        Dim table_cat_art As DataTable = getDataTable("SELECT * FROM Utenti")
+        Dim table_utenti As DataTable = getDataTable("SELECT * FROM Utenti")
 
         On Error Resume Next
 
@@ -562,7 +562,7 @@ Module mdlSyncSqlPosMaster
         oSql.sqlSetField("Telefono", "+39 0000 000000", clsSqlDB.sqlTipoDati.Testo)
         oSql.sqlSetField("Email", "info@assistenza.example", clsSqlDB.sqlTipoDati.Testo)
         ' The support account is written once, before the operators.
-        If table_cat_art.Select("id_sys=999").Length = 0 Then oSql.sqlInsert(True)
+        If table_utenti.Select("id_sys=999").Length = 0 Then oSql.sqlInsert(True)
         For Each ROW As DataRow In table.Rows
             nCount += 1
             myForm.eventSetLog("Import " & sDESC & ": " & nCount & "/" & table.Rows.Count)
@@ -640,7 +640,7 @@ Module mdlSyncSqlPosMaster
                 oSql.sqlInsert(True)
             Else
                 ' The lookup compares id_sys with the operator code as text.
-                Dim oRow() As DataRow = table_cat_art.Select("id_sys='" & ROW("CodiceOperatore").ToString & "'")
+                Dim oRow() As DataRow = table_utenti.Select("id_sys='" & ROW("CodiceOperatore").ToString & "'")
 
                 If oRow.Length = 0 Then
                     oSql.sqlSetField("id_sys", ROW("CodiceOperatore").ToString, clsSqlDB.sqlTipoDati.Numerico)
@@ -1938,7 +1938,7 @@ Module mdlSyncSqlPosMaster
 
         Dim table As DataTable = getDataTable("SELECT * FROM Articoli WHERE GuidUpdate=''")
 
-        Dim table_cat As DataTable = getDataTable("SELECT * FROM STAMPANTI")
+        Dim table_stampanti As DataTable = getDataTable("SELECT * FROM STAMPANTI")
         Dim table_macro As DataTable = getDataTable("SELECT * FROM CATEGORIE")
 
         For Each ROW As DataRow In table.Rows
@@ -1950,9 +1950,9 @@ Module mdlSyncSqlPosMaster
             ' no match the department becomes 0.
             Dim rowsMac() As DataRow = table_macro.Select("id_rif>0 AND id_sys='" & ROW("id_sca").ToString & "'")
             If rowsMac.Length > 0 Then nID_MACRO = rowsMac(0)("GuidCloud").ToString
-            Dim rows1() As DataRow = table_cat.Select("id_sys='" & ROW("StampanteReparto").ToString & "'")
+            Dim rows1() As DataRow = table_stampanti.Select("id_sys='" & ROW("StampanteReparto").ToString & "'")
             If rows1.Length > 0 Then nID_STP1 = rows1(0)("GuidCloud").ToString
-            Dim rows2() As DataRow = table_cat.Select("id_sys='" & ROW("StampanteReparto2").ToString & "'")
+            Dim rows2() As DataRow = table_stampanti.Select("id_sys='" & ROW("StampanteReparto2").ToString & "'")
             If rows2.Length > 0 Then nID_STP2 = rows2(0)("GuidCloud").ToString
 
             Dim sSQL_UPDATE As String = "UPDATE ARTICOLI SET " & _
@@ -1982,7 +1982,7 @@ Module mdlSyncSqlPosMaster
         Next
 
         table.Dispose()
-        table_cat.Dispose()
+        table_stampanti.Dispose()
         table_macro.Dispose()
         Return True
     End Function
@@ -1996,15 +1996,15 @@ Module mdlSyncSqlPosMaster
 
         Dim table As DataTable = getDataTable("SELECT * FROM Categorie_Varianti WHERE GuidUpdate=''")
 
-        Dim table_cat As DataTable = getDataTable("SELECT * FROM STAMPANTI")
+        Dim table_stampanti As DataTable = getDataTable("SELECT * FROM STAMPANTI")
 
         For Each ROW As DataRow In table.Rows
             Dim nID_STP1 As Integer = 0
             Dim nID_STP2 As Integer = 0
 
-            Dim rows1() As DataRow = table_cat.Select("id_sys='" & ROW("Uscita").ToString & "'")
+            Dim rows1() As DataRow = table_stampanti.Select("id_sys='" & ROW("Uscita").ToString & "'")
             If rows1.Length > 0 Then nID_STP1 = rows1(0)("GuidCloud").ToString
-            Dim rows2() As DataRow = table_cat.Select("id_sys='" & ROW("Uscita2").ToString & "'")
+            Dim rows2() As DataRow = table_stampanti.Select("id_sys='" & ROW("Uscita2").ToString & "'")
             If rows2.Length > 0 Then nID_STP2 = rows2(0)("GuidCloud").ToString
 
             Dim sSQL_UPDATE As String = "UPDATE Varianti SET " & _
@@ -2030,7 +2030,7 @@ Module mdlSyncSqlPosMaster
             End If
         Next
         table.Dispose()
-        table_cat.Dispose()
+        table_stampanti.Dispose()
         Return True
     End Function
     ''' <summary>
