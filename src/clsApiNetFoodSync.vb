@@ -442,10 +442,8 @@ Public Class clsApiNetFoodSync
     ''' </summary>
     Public Function postDataString(ByVal m_WebServiceUrl As String, ByVal dictData As Object) As Boolean
         Dim wc As New System.Net.WebClient()
-        Dim rawpage As String = String.Empty
         Dim responseData As Byte()
         Dim postData As Byte() = Nothing
-        Dim jsonSerialized As String = String.Empty
         Dim response As String = String.Empty
 
         Try

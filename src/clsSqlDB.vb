@@ -433,7 +433,7 @@ ErrHandler:
             End If
         Next j
         ' Throws when no installed encoder matches; GDI+ normally provides image/jpeg.
-        Throw New ArgumentOutOfRangeException(System.[String].Format("'{0}' not supported", mimeType))
+        Throw New ArgumentOutOfRangeException(String.Format("'{0}' not supported", mimeType))
     End Function
 
     ''' <summary>Funzione per il resize e la ricompressione delle immagini in byte per un maggiore comprerssione dello spazio nel db per le immagini</summary>
@@ -462,11 +462,9 @@ ErrHandler:
     ''' <remarks></remarks>
     Public Function getCompressImageFromBinary(ByVal oImage() As Byte, Optional ByVal quality As Long = 50) As Byte()
         Dim oSecondImage As System.Drawing.Image
-        Dim lImageRatio As Long
         Dim oResult As System.IO.MemoryStream = New System.IO.MemoryStream
         Dim parameterSet As EncoderParameters = New EncoderParameters(1)
         parameterSet.Param(0) = New EncoderParameter(Encoder.Quality, quality)
-        Dim i As Integer
         Dim Memory As System.IO.MemoryStream
 
         ' Input that is not a picture throws to the caller, so no empty image is stored.
@@ -519,7 +517,7 @@ ErrHandler:
         g.DrawImage(imgOriginal, New Rectangle(0, 0, nMaxWidth, yNewHeight))
         g.Dispose()
 
-        Return CType(bmpResized, Image)
+        Return bmpResized
     End Function
 
 End Class

@@ -77,43 +77,43 @@ Public Class frmMSQLConfig
         ' Days are stored as "n;" with 1 for Monday through 7 for Sunday. For example, Monday,
         ' Wednesday and Sunday give "1;3;7;". Because every digit is followed by ";", each
         ' Contains matches exactly one day.
-        If My.Settings.GiorniInvioReport.ToString.Contains("1;") Then
+        If My.Settings.GiorniInvioReport.Contains("1;") Then
             chkLunedi.Checked = True
         Else
             chkLunedi.Checked = False
         End If
 
-        If My.Settings.GiorniInvioReport.ToString.Contains("2;") Then
+        If My.Settings.GiorniInvioReport.Contains("2;") Then
             chkMartedi.Checked = True
         Else
             chkMartedi.Checked = False
         End If
 
-        If My.Settings.GiorniInvioReport.ToString.Contains("3;") Then
+        If My.Settings.GiorniInvioReport.Contains("3;") Then
             chkMercoledi.Checked = True
         Else
             chkMercoledi.Checked = False
         End If
 
-        If My.Settings.GiorniInvioReport.ToString.Contains("4;") Then
+        If My.Settings.GiorniInvioReport.Contains("4;") Then
             chkGiovedi.Checked = True
         Else
             chkGiovedi.Checked = False
         End If
 
-        If My.Settings.GiorniInvioReport.ToString.Contains("5;") Then
+        If My.Settings.GiorniInvioReport.Contains("5;") Then
             chkVenerdi.Checked = True
         Else
             chkVenerdi.Checked = False
         End If
 
-        If My.Settings.GiorniInvioReport.ToString.Contains("6;") Then
+        If My.Settings.GiorniInvioReport.Contains("6;") Then
             chkSabato.Checked = True
         Else
             chkSabato.Checked = False
         End If
 
-        If My.Settings.GiorniInvioReport.ToString.Contains("7;") Then
+        If My.Settings.GiorniInvioReport.Contains("7;") Then
             chkDomenica.Checked = True
         Else
             chkDomenica.Checked = False

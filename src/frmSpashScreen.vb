@@ -27,7 +27,7 @@ Public Class frmSpashScreen
             lblText.Text = "Attivazione servizio ZenlenorSync in corso..."
         End If
 
-        lblVersione.Text = "Versione: " & Application.ProductVersion.ToString
+        lblVersione.Text = "Versione: " & Application.ProductVersion
 
     End Sub
 

@@ -10,7 +10,7 @@ Public Class frmSync
             lblTitolo.Text = "EldeLor Service"
             niNetBar.Text = "EldeLor Service"
         End If
-        lblVersione.Text = "Versione: " & Application.ProductVersion.ToString
+        lblVersione.Text = "Versione: " & Application.ProductVersion
 
         niNetBar.Icon = My.Resources.icon_cloud_stop
 
@@ -301,7 +301,7 @@ Public Class frmSync
 
             ' Each day in GiorniInvioReport must be followed by ";". With "1;3;" the report goes
             ' out on Monday and Wednesday, and a trailing day without ";" never matches.
-            If My.Settings.GiorniInvioReport.ToString.Contains(intGiorno.ToString & ";") Then
+            If My.Settings.GiorniInvioReport.Contains(intGiorno.ToString & ";") Then
 
                 strOra = Today.ToShortDateString & " " & My.Settings.OrarioInvioReport
 

@@ -88,7 +88,7 @@ ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As Strin
     Public Function getProcessExists() As Boolean
 
         'Controllo se il programma non è pertato
-        Dim arrRunning() As Process = Process.GetProcessesByName(Application.ProductName.ToString)
+        Dim arrRunning() As Process = Process.GetProcessesByName(Application.ProductName)
 
         ' GetProcessesByName also returns this process, so one running copy gives UBound 0; True
         ' means at least one other process with the same name exists.

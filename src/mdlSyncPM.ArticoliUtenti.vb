@@ -453,7 +453,7 @@ Partial Module mdlSyncPM
 
         For x = 0 To mRow.Length - 1
 
-            Dim mCol() As String = Split(mRow(x).ToString, sSepColonna)
+            Dim mCol() As String = Split(mRow(x), sSepColonna)
 
             ' The column count comes from the first row only. Later rows with more fields raise an
             ' error that is skipped, so their extra fields are dropped. Shorter rows leave the
@@ -467,7 +467,7 @@ Partial Module mdlSyncPM
             Dim dR As DataRow = dt.Rows.Add()
 
             For y = 0 To mCol.Length - 1
-                dR.Item(y) = mCol(y).ToString
+                dR.Item(y) = mCol(y)
             Next
         Next
 

@@ -18,8 +18,6 @@ Partial Module mdlSyncPM
 
         Dim db As New clsSqlDB
         Dim strNomeTabella As String = "Attività"
-        Dim iCounter As Integer = 0
-        Dim dtTemp As DataTable
         Dim strTemp As String
 
 
@@ -75,8 +73,8 @@ Partial Module mdlSyncPM
                 ' after a second dash are ignored.
                 Dim arrCap As String() = Split(sCittaLocale, "-")
                 If arrCap.Length > 1 Then
-                    sCAPLocale = arrCap(0).ToString.Trim
-                    sCittaLocale = arrCap(1).ToString.Trim
+                    sCAPLocale = arrCap(0).Trim
+                    sCittaLocale = arrCap(1).Trim
 
                 End If
                 If sCAPLocale.Trim = String.Empty Then sCAPLocale = "00000"
@@ -257,8 +255,6 @@ Partial Module mdlSyncPM
         Dim db As New clsSqlDB
         Dim strNomeTabella As String = "Sale"
         Dim iCounter As Integer = 0
-        Dim dtSale As DataTable
-        Dim strTemp As String
         Dim bolMultiSala As Boolean = False
         Dim m_Dir As String = String.Empty
         Dim m_DirSale As String = String.Empty

@@ -21,7 +21,6 @@ Partial Module mdlSyncPM
         Dim oDB As New clsSqlDB
         Dim strTable As String = "Documenti"
         Dim lngTot As Integer = 0
-        Dim lngOk As Integer = 0
         Dim strNoteErrore As String = String.Empty
         Dim strFilter As String = String.Empty
         Dim lngYear As Integer = 2021
@@ -48,7 +47,6 @@ Partial Module mdlSyncPM
         Dim oDtReparti As DataTable = getAccessDataTable(oConnBase, "SELECT * FROM Reparti", False)
         Dim lngNumeroChiusuraCassa As Long = 0
         Dim dtChiusuraCassaData As Date
-        Dim lngIDUtente As Long
         Dim collCodici As New Collection
         Dim strCodice As String
         ' Receipts numbered 1 each begin a till closure. Their count decides whether a new closing
@@ -62,7 +60,6 @@ Partial Module mdlSyncPM
             If oDtTesta.Rows.Count > 0 Then myForm.eventSetLog(Now() & " - Importazione Tabella Training")
         End If
         For Each oRowTesta As DataRow In oDtTesta.Rows
-            Dim lngNumeroRiga As Integer = 0
             Dim NumeroDocumento As Long = 0
             Dim ImportoDocumento As Decimal = 0
             Dim ImportoCalcolato As Decimal = 0

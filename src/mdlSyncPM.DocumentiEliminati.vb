@@ -193,7 +193,7 @@ Partial Module mdlSyncPM
 
                     ' C, R and U store the document amount negated. Any other cancellation code
                     ' keeps the till's sign.
-                    If strTipoCancelazione.ToString.ToUpper = "C" Or strTipoCancelazione.ToString.ToUpper = "R" Or strTipoCancelazione.ToString.ToUpper = "U" Then
+                    If strTipoCancelazione.ToUpper = "C" Or strTipoCancelazione.ToUpper = "R" Or strTipoCancelazione.ToUpper = "U" Then
                         'Come si svolge
                         'Allora se l'operazione è stata la chiusura conta e poi c'è stata una Reso : il totale sarà quindi negativo < importo
                         'Se invece dopo la chiusura ci fosse stato uno storno avremeo avuto un Undo dato che la passat era stata una chiusura conta
@@ -363,7 +363,7 @@ Partial Module mdlSyncPM
                             sqlDB.sqlSetField("quantita", Quantita, clsSqlDB.sqlTipoDati.Numerico)
                             ' Only price and amount are negated for C, R and U. Quantity stays
                             ' positive.
-                            If strTipoCancelazione.ToString.ToUpper = "C" Or strTipoCancelazione.ToString.ToUpper = "R" Or strTipoCancelazione.ToString.ToUpper = "U" Then
+                            If strTipoCancelazione.ToUpper = "C" Or strTipoCancelazione.ToUpper = "R" Or strTipoCancelazione.ToUpper = "U" Then
 
                                 sqlDB.sqlSetField("prezzo", CorpoDoc_PREZZO * -1, clsSqlDB.sqlTipoDati.Numerico)
                                 sqlDB.sqlSetField("importo", CorpoDoc_IMPORTO * -1, clsSqlDB.sqlTipoDati.Numerico)
@@ -382,14 +382,14 @@ Partial Module mdlSyncPM
 
                             ' Summed with the same sign as written, so the total is directly
                             ' comparable with TotaleRiga.
-                            If strTipoCancelazione.ToString.ToUpper = "C" Or strTipoCancelazione.ToString.ToUpper = "R" Or strTipoCancelazione.ToString.ToUpper = "U" Then
+                            If strTipoCancelazione.ToUpper = "C" Or strTipoCancelazione.ToUpper = "R" Or strTipoCancelazione.ToUpper = "U" Then
                                 aggTotaleRiga = aggTotaleRiga + (CorpoDoc_IMPORTO * -1)
                             Else
                                 aggTotaleRiga = aggTotaleRiga + CorpoDoc_IMPORTO
                             End If
 
                             'Causali da gestire, R=Reso , U=Storno , C=chiusura conto
-                            If lngArticolo > 0 AndAlso (strTipoCancelazione.ToString.ToUpper = "C" Or strTipoCancelazione.ToString.ToUpper = "R" Or strTipoCancelazione.ToString.ToUpper = "U") Then
+                            If lngArticolo > 0 AndAlso (strTipoCancelazione.ToUpper = "C" Or strTipoCancelazione.ToUpper = "R" Or strTipoCancelazione.ToUpper = "U") Then
                                 ' Stock movements only for lines with a matched article. They use
                                 ' the unsigned price and quantity.
                                 SalvaMovimentiArticoli("C", Now, lngDocNum, strTipoDocumento, lngArticolo, "", Decimal.Zero, CorpoDoc_PREZZO, Quantita, String.Empty, String.Empty, 0, "CAN", False, "", True)

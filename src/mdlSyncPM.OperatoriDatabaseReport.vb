@@ -312,7 +312,6 @@ Partial Module mdlSyncPM
     'INVIO REPORT EMAIL
     Public Function InviaReportEmail(ByVal m_ImportType As String)
 
-        Dim targetEmail As String = My.Settings.EmailInvioReport
         Dim myDS As DataSet = New DataSet("Report")
 
         myForm.eventSetLog("Creazione file per invio report....")
@@ -457,7 +456,6 @@ Partial Module mdlSyncPM
 
         aTable = getDataTable(cSQL, "Table", False)
 
-        Dim cLastID As String = String.Empty
         Dim nTotQuantita, nTotImporto As Decimal
         nTotQuantita = 0
         nTotImporto = 0

@@ -1,7 +1,6 @@
 Partial Module mdlSyncPM
 
     Public Function ReportVendutoArticoli() As DataTable
-        Dim strSQL As String = String.Empty
         Dim tb As New DataTable
         Dim tbStat As New DataTable("VendutoArticoli")
         tbStat.Columns.Add("id_art")
@@ -76,7 +75,6 @@ Partial Module mdlSyncPM
 
     Private Function getSQL(Optional ByVal sTurno As String = "", Optional ByVal bolSoloPagamentiSospesi As Boolean = False, Optional ByVal bolEscludiDivisioneConti As Boolean = True) As DataTable
         Dim sSQL As String = String.Empty
-        Dim TitoloTurno As String = String.Empty
         Dim dataInizioReport As Date = FormatDateTime(Today.AddDays(-CInt(My.Settings.TipologiaReport)), DateFormat.ShortDate)
         Dim dataFineReport As Date = FormatDateTime(Today, DateFormat.ShortDate)
 

@@ -22,7 +22,6 @@ Partial Module mdlSyncPM
     'importa file da posmaster
     Public Function OpenConnectionPosMaster(Optional sTypeApp As String = "POSMASTER") As Boolean
 
-        Dim strConnPosMaster As String
         Dim strConnPMTraining As String
         Dim strConnPMCancellazioni As String
         Dim strConnPMStorni As String
@@ -44,7 +43,6 @@ Partial Module mdlSyncPM
 
         Dim strConnection As String = String.Empty
         Dim strConnectionSQL As String = "Provider=SQLNCLI11; Server=" & MSQL_LocalServer & ";Database=" & MSQL_LocalDatabase & ";UID=" & MSQL_LocalUser & ";PWD=" & MSQL_LocalPassword & ";"
-        Dim strConnectionSQLPosRest As String = "Provider=SQLNCLI11; Server=" & MSQL_LocalServer & ";Database=" & MSQL_LocalDatabase & ";UID=" & MSQL_LocalUser & ";PWD=" & MSQL_LocalPassword & ";"
 
         If (IO.File.Exists(strDB) = True) Then
             strConnection = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDB & ";Jet OLEDB:Database Password=" & strPasswordDB & ";Mode=Share Deny None"
@@ -247,7 +245,6 @@ Partial Module mdlSyncPM
     Private Function ImportPosMasterCategorie(ByRef oConn As OleDbConnection, Optional bolReImport As Boolean = False) As Boolean
         'importa categorie da postmaster
         Dim iID As Long
-        Dim sSQL As String
         Dim dTableName As String = "Categorie"
         Dim iCount As Integer = 0
 
@@ -394,12 +391,10 @@ Partial Module mdlSyncPM
     Private Function ImportPosMasterVarianti(ByRef oConn As OleDbConnection, Optional bolReImport As Boolean = False) As Boolean
 
         'importa varianti da postmaster
-        Dim sSQL As String
         Dim dTableName As String = "Categorie_Varianti"
         Dim mySq As clsSqlDB = New clsSqlDB
 
         On Error Resume Next
-        Dim stampanteSql As String = ""
 
         ' As with categories, an existing remote Categorie_Varianti table switches the import to
         ' update mode.

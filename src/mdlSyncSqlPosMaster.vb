@@ -677,7 +677,7 @@ Module mdlSyncSqlPosMaster
         Dim ii As Integer = 0
 
         For i = 0 To nRows.Length - 1
-            nCols = Split(nRows(i).ToString, sSepColonna)
+            nCols = Split(nRows(i), sSepColonna)
 
             If i = 0 Then
                 For ii = 0 To nCols.Length - 1
@@ -688,7 +688,7 @@ Module mdlSyncSqlPosMaster
             Dim ROW As DataRow = dt.Rows.Add()
 
             For ii = 0 To nCols.Length - 1
-                ROW(ii) = nCols(ii).ToString
+                ROW(ii) = nCols(ii)
             Next
         Next
 
