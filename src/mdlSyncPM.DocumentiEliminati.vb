@@ -90,7 +90,7 @@ Partial Module mdlSyncPM
         Dim intDocRiga As Integer = 0
         Dim dtpChiusuraCassaData As Date
 
-        Dim aggtivy As New Collection
+        Dim collDocumentiImportati As New Collection
 
         Dim RecCassa_PosMaster() As DataRow
 
@@ -123,9 +123,9 @@ Partial Module mdlSyncPM
                 ' example, 05/03/2024 13:45:10 with number 12 gives "050324134510_12". Only the
                 ' first row per key in this run is imported.
                 strID = CDate(DocTest_PosMaster("Data").ToString).ToString("ddMMyyHHmmss") & "_" & DocTest_PosMaster("NumeroDocumento").ToString
-                If (Not aggtivy.Contains(strID)) Then
+                If (Not collDocumentiImportati.Contains(strID)) Then
 
-                    aggtivy.Add(strID, strID)
+                    collDocumentiImportati.Add(strID, strID)
 
                     intRecord = intRecord + 1
                     myForm.eventSetLog(" Import Documenti Ripristinati, Cancellati e Convertiti : " & intRecord & "/" & Rec_POSMASTER.Rows.Count)

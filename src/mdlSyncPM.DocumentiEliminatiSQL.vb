@@ -19,7 +19,7 @@ Partial Module mdlSyncPM
     Private Function ImportPosMasterDocumentiEliminatiSQL(ByRef oConn As OleDb.OleDbConnection, ByRef oConnBase As OleDb.OleDbConnection, Optional ByVal bolTraining As Boolean = False) As Boolean
 
         Dim mySqlDB As New clsSqlDB
-        Dim cuontDoc As Integer = 0
+        Dim countDoc As Integer = 0
         Dim reportErrori As String = String.Empty
         Dim sqlQuery As String = String.Empty
         ' Fallback start point, so that on the first run every cancelled document qualifies.
@@ -81,8 +81,8 @@ Partial Module mdlSyncPM
                     ' The check above is required, because adding an existing key to a Collection
                     ' throws.
                     collNumeroDocumento.Add(chiaveDocumento, chiaveDocumento)
-                    cuontDoc = cuontDoc + 1
-                    myForm.eventSetLog(" Import Documenti Ripristinati, Cancellati e Convertiti : " & cuontDoc & "/" & dtr.Rows.Count)
+                    countDoc = countDoc + 1
+                    myForm.eventSetLog(" Import Documenti Ripristinati, Cancellati e Convertiti : " & countDoc & "/" & dtr.Rows.Count)
                     TipoCancellazione = r("Cancellato").ToString
                     Dim dtr_dettaglio_nr As DataRow() = dtr_dettaglio.Select("IDChiusura=" & r("IDChiusura").ToString)
 

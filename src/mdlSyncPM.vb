@@ -407,7 +407,7 @@ Partial Module mdlSyncPM
 
         For Each r As DataRow In dtSource.Rows
 
-            Dim sListini As String = String.Empty
+            Dim sReparti As String = String.Empty
 
             ' Ids_Cat lists every department the variant belongs to in the form "[12]; [15]; ",
             ' and is left empty when the variant has no department.
@@ -415,7 +415,7 @@ Partial Module mdlSyncPM
             Dim cont As Integer = 0
             If (dr1 IsNot Nothing) Then
                 For cont = 0 To dr1.Length - 1
-                    sListini = sListini & "[" & dr1(cont)("IDReparto").ToString & "]; "
+                    sReparti = sReparti & "[" & dr1(cont)("IDReparto").ToString & "]; "
                 Next
             End If
 
@@ -426,7 +426,7 @@ Partial Module mdlSyncPM
 
             mySq.sqlSetField("GuidCloud", r("Codice").ToString, clsSqlDB.sqlTipoDati.Testo)
             mySq.sqlSetField("id_cat", 0, clsSqlDB.sqlTipoDati.Numerico)
-            mySq.sqlSetField("Ids_Cat", sListini, clsSqlDB.sqlTipoDati.Testo)
+            mySq.sqlSetField("Ids_Cat", sReparti, clsSqlDB.sqlTipoDati.Testo)
             mySq.sqlSetField("id_art", 0, clsSqlDB.sqlTipoDati.Numerico)
             mySq.sqlSetField("tipo", "A", clsSqlDB.sqlTipoDati.Testo)
             mySq.sqlSetField("descrizione", r("DescrizioneB").ToString.ToUpper, clsSqlDB.sqlTipoDati.Testo)

@@ -1719,16 +1719,16 @@ Module mdlSyncSqlPosMaster
     ''' search to top-level categories. Callers treat 0 as not found.
     ''' </summary>
     Private Function getCategoriaFromName(ByVal nome As String, Optional ByVal bolCategorie As Boolean = False) As Long
-        Dim CONN_MYSQL As New SqlClient.SqlConnection
+        Dim CONN_SQL As New SqlClient.SqlConnection
         Dim CMD As New SqlClient.SqlCommand
         Dim rst As SqlClient.SqlDataReader
         Dim nRet As String = String.Empty
 
         On Error Resume Next
 
-        CONN_MYSQL.connectionstring = m_RemoteConnectionString
-        CONN_MYSQL.open()
-        CMD.connection = CONN_MYSQL
+        CONN_SQL.connectionstring = m_RemoteConnectionString
+        CONN_SQL.open()
+        CMD.connection = CONN_SQL
         CMD.commandtext = "Select id_sys  FROM Categorie WHERE Descrizione=@nome"
         CMD.Parameters.AddWithValue("@nome", nome)
         If bolCategorie = True Then
@@ -1740,8 +1740,8 @@ Module mdlSyncSqlPosMaster
             nRet = rst("id_sys").ToString
         End If
 
-        CONN_MYSQL.close()
-        CONN_MYSQL.dispose()
+        CONN_SQL.close()
+        CONN_SQL.dispose()
         rst.close()
         CMD.dispose()
 
